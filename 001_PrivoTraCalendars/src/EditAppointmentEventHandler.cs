@@ -1,0 +1,7 @@
+namespace PrivoTra.Calendars
+{
+	/// <summary>
+	/// 	Represents a method that will handle the <see cref="CalendarControl.EditAppointment" /> event.
+	/// </summary>
+	public delegate void EditAppointmentEventHandler (object sender, EditAppointmentEventArgs args);
+}

@@ -1,0 +1,7 @@
+namespace PrivoTra.Calendars
+{
+	/// <summary>
+	///		Represents a method that will handle the <see cref="CalendarControl.SelectionChanged" /> event.
+	/// </summary>
+	public delegate void SelectionChangedEventHandler (object sender, SelectionChangedEventArgs args);
+}

@@ -1,0 +1,76 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace BriviNix.ElementsEx
+{
+	/// <summary>
+	/// Summary description for ComputerNameStatusPanel.
+	/// </summary>
+	public class ComputerNameStatusPanel : BaseStatusPanel
+	{
+		public ComputerNameStatusPanel() : base()
+		{
+			base.AutoSize = StatusBarPanelAutoSize.Contents;
+		}
+
+		public override void HideObjects(bool hide)
+		{
+		}  
+
+		internal override void PaintSelf(Rectangle r, Graphics g)
+		{
+			base.PaintSelf(r, g);
+
+			int textHeight = CanvasUtilities.TextHeight(Text,Font,g);
+			int textWidth  = CanvasUtilities.TextWidth(Text,Font,g);
+
+			int top	= r.Top;
+
+			if(BorderStyle == BorderStyle.Groove || BorderStyle == BorderStyle.Ridge)
+			{
+				top++;
+			}
+
+			if(textHeight < r.Height) 
+			{
+				top += ((r.Height - textHeight) / 2) + 1; 
+			}
+
+
+			Rectangle textRect = r;
+			textRect.Y = top;
+
+			if(Alignment == HorizontalAlignment.Center)
+			{
+				if(textWidth < textRect.Width)
+				{
+					textRect.Width = textWidth;
+					textRect.X += (r.Width - textWidth) / 2;
+				}
+			}
+			else if(Alignment == HorizontalAlignment.Right)
+			{
+				if(textWidth < textRect.Width)
+				{
+					textRect.Width = textWidth;
+					textRect.X += r.Width - textWidth;
+				}
+			}
+
+			StringFormat	stringFormat	= new StringFormat();
+			stringFormat.FormatFlags		|= StringFormatFlags.NoWrap;
+
+			Text = System.Environment.MachineName;
+			g.DrawString(Text,Font,new SolidBrush(ForeColor),textRect,stringFormat);
+		}  
+
+		internal override void SizeSelfToContents()
+		{
+			Width = CanvasUtilities.TextWidth(Text,Font,this.CreateGraphics());
+		}
+
+		internal override void SetPanelObject()
+		{}
+	}
+}

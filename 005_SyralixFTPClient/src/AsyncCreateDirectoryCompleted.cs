@@ -1,0 +1,4 @@
+namespace Syralix.FTPClient
+{
+	public delegate void AsyncCreateDirectoryCompleted(object sender, AsyncCreateDirectoryCompletedEventArgs e);
+}

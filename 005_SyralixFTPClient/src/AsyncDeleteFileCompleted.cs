@@ -1,0 +1,8 @@
+namespace Syralix.FTPClient
+{
+	#region Event handlers
+	
+	public delegate void AsyncDeleteFileCompleted(object sender, AsyncDeleteFileCompletedEventArgs e);
+	
+	#endregion	
+}

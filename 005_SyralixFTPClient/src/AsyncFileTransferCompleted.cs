@@ -1,0 +1,8 @@
+namespace Syralix.FTPClient
+{
+	#region Event handlers
+	
+	public delegate void AsyncFileTransferCompleted(object sender, AsyncFileTransferCompletedEventArgs e);
+	
+	#endregion	
+}

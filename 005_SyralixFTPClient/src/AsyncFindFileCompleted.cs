@@ -1,0 +1,8 @@
+namespace Syralix.FTPClient
+{
+	#region Event handlers
+	
+	public delegate void AsyncFindFileCompleted(object sender, AsyncFindFileCompletedEventArgs e);
+
+	#endregion	
+}

@@ -1,0 +1,8 @@
+namespace Syralix.FTPClient
+{
+	#region Event handlers
+	
+	public delegate void AsyncRenameFileCompleted(object sender, AsyncRenameFileCompletedEventArgs e);
+	
+	#endregion	
+}

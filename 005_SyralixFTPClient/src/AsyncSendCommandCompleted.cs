@@ -1,0 +1,6 @@
+namespace Syralix.FTPClient
+{
+	#region Event handlers
+	public delegate void AsyncSendCommandCompleted(object sender, AsyncSendCommandCompletedEventArgs e);
+	#endregion	
+}

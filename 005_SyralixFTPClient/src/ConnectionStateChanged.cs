@@ -1,0 +1,4 @@
+namespace Syralix.FTPClient
+{
+	public delegate void ConnectionStateChanged(object sender, ConnectionStateChangedEventArgs e);
+}

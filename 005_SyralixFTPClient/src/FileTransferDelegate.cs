@@ -1,0 +1,4 @@
+namespace Syralix.FTPClient
+{
+	public delegate void FileTransferDelegate(object sender, FileTransferEventArgs e);
+}

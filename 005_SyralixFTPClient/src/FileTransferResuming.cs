@@ -1,0 +1,8 @@
+namespace Syralix.FTPClient
+{
+	public enum FileTransferResuming
+	{
+		Resume,
+		Overwrite
+	}
+}

@@ -1,0 +1,8 @@
+namespace Syralix.FTPClient
+{
+	public enum FileTransferType
+	{
+		ASCII,
+		Binary
+	}
+}
