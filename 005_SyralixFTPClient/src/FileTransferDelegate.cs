@@ -1,4 +1,10 @@
+using System;
+
 namespace Syralix.FTPClient
 {
 	public delegate void FileTransferDelegate(object sender, FileTransferEventArgs e);
+
+	public class FileTransferEventArgs : EventArgs
+	{
+	}
 }
