@@ -10,8 +10,8 @@ namespace Syralix.FTPClient.Tests
 	// A real FTP server (Debian's python3-pyftpdlib) on a loopback port, serving a temporary folder
 	public sealed class FtpServer : IDisposable
 	{
-		public const string User = "tester";
-		public const string Password = "secret";
+		public const string User = "user";
+		public const string Password = "pass";
 		
 		private readonly Process process;
 		public readonly string Root;

@@ -219,8 +219,12 @@ namespace BP2X.ServerPlugins
                 ExeConfigurationFileMap m = new ExeConfigurationFileMap();
                 m.ExeConfigFilename = _pluginsDirectory + Path.DirectorySeparatorChar + "NowPlayingWebExportPlugin.config";
                 Configuration config = ConfigurationManager.OpenMappedExeConfiguration(m, ConfigurationUserLevel.None);
-                config.Sections.Remove("NowPlayingWebExportPluginSettings");
-                config.Sections.Add("NowPlayingWebExportPluginSettings", _settings);
+                ConfigurationSection saved = config.GetSection("NowPlayingWebExportPluginSettings");
+                if (saved == null)
+                    config.Sections.Add("NowPlayingWebExportPluginSettings", _settings);
+                else // update the section the file holds: it cannot be removed and added again
+                    foreach (PropertyInformation p in _settings.ElementInformation.Properties)
+                        saved.ElementInformation.Properties[p.Name].Value = p.Value;
                 config.Save();
 
                 // re-read config
@@ -318,7 +322,7 @@ namespace BP2X.ServerPlugins
                                 break;
                         }
 
-                        String toPath = _templatefilename.Substring(0, _templatefilename.LastIndexOf(@"\") + 1) + _outputfilename;
+                        String toPath = _templatefilename.Substring(0, _templatefilename.LastIndexOf(Path.DirectorySeparatorChar) + 1) + _outputfilename;
                         StreamWriter sw = new StreamWriter(toPath, false, Encoding.UTF32);
                         sw.Write(_output);
                         sw.Close();

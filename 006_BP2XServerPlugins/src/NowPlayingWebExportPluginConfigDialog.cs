@@ -160,7 +160,7 @@ namespace BP2X.ServerPlugins
                 textBoxOutputFilename.Text = "nowplaying.txt";
                 
                 // the output file is saved in the same directory as the template file
-                DirectoryInfo dd = new DirectoryInfo(d.FileName.Substring(0,d.FileName.LastIndexOf(@"\")));
+                DirectoryInfo dd = new DirectoryInfo(d.FileName.Substring(0,d.FileName.LastIndexOf(Path.DirectorySeparatorChar)));
                 folderBrowserDialog1.SelectedPath = dd.FullName;
             }
         }
@@ -172,7 +172,7 @@ namespace BP2X.ServerPlugins
         /// <param name="e"></param>
         private void NowPlayingWebExportPluginConfigDialog_Load(object sender, EventArgs e)
         {
-            StreamReader sr = new StreamReader(Application.StartupPath + @"\tagslisting.txt");
+            StreamReader sr = new StreamReader(Application.StartupPath + Path.DirectorySeparatorChar + "tagslisting.txt");
             richTextBoxReplacement.Text = sr.ReadToEnd();
             sr.Close();
         }
