@@ -193,7 +193,7 @@ Public Class DataToolbar
         strNamePrompt = ""
 
         For i = 0 To FieldManager.Fields.Count - 1
-            Field = FieldManager.Fields(i)
+            Field = FieldManager.Item(i)
             If Field.IsDirty(FieldManager.CurrentRow) Then
                 strNamePrompt = strNamePrompt & " - " & Field.Name
             End If

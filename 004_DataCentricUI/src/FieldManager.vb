@@ -250,12 +250,18 @@ Public Class FieldManager
 
         colFields.Add(ctlField.Name, objField)
 
-        ' Click, MouseUp and KeyUp cover every control type, including check boxes and radio
-        ' panels that have no change event hooked here. Each of these events triggers a dirty
-        ' check.
+        ' Click, MouseUp and KeyUp cover every control type, including check boxes that have no
+        ' change event hooked here. Each of these events triggers a dirty check. A click on a
+        ' radio button raises none of its panel's events, so the buttons' CheckedChanged is hooked.
         AddHandler ctlField.Click, AddressOf CommonHandler
         AddHandler ctlField.MouseUp, AddressOf MouseUpHandler
         AddHandler ctlField.KeyUp, AddressOf KeyUpHandler
+
+        If TypeOf ctlField Is System.Windows.Forms.Panel Then
+            For Each rdo As System.Windows.Forms.Control In ctlField.Controls
+                If TypeOf rdo Is System.Windows.Forms.RadioButton Then AddHandler CType(rdo, System.Windows.Forms.RadioButton).CheckedChanged, AddressOf CommonHandler
+            Next
+        End If
 
         If TypeOf ctlField Is System.Windows.Forms.TextBox Then
             Dim tb As System.Windows.Forms.TextBox = CType(ctlField, System.Windows.Forms.TextBox)
