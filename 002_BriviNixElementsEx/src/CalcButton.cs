@@ -79,7 +79,7 @@ namespace BriviNix.ElementsEx
 						return "MR";
 					case CalculatorButton.MemoryStore:
 						return "MS";
-					case CalculatorButton.MemorySub:
+					case CalculatorButton.MemorySubtract:
 						return "M-";
 					case CalculatorButton.Multiply:
 						return "*";

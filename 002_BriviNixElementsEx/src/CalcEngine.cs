@@ -177,7 +177,7 @@ namespace BriviNix.ElementsEx
 				case CalculatorButton.MemoryStore:
 					this.PerformMemStore();
 					break;
-				case CalculatorButton.MemorySub:
+				case CalculatorButton.MemorySubtract:
 					this.PerformMemSubtract();
 					break;
 				case CalculatorButton.Multiply:

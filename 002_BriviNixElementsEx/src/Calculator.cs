@@ -1223,4 +1223,74 @@ namespace BriviNix.ElementsEx
 	}
 	#endregion
 
+	/// <summary>
+	/// The calculator's keys; each value is the key's index in the button array.
+	/// </summary>
+	public enum CalculatorButton
+	{
+		None = -1,
+		Zero,
+		One,
+		Two,
+		Three,
+		Four,
+		Five,
+		Six,
+		Seven,
+		Eight,
+		Nine,
+		Decimal,
+		Add,
+		Subtract,
+		Multiply,
+		Divide,
+		Equal,
+		ChangeSign,
+		SquareRoot,
+		Percent,
+		Invert,
+		Clear,
+		ClearEntry,
+		Backspace,
+		ClearTape,
+		MemoryStore,
+		MemoryRecall,
+		MemoryClear,
+		MemoryAdd,
+		MemorySubtract
+	}
+
+	public enum CalculatorOperation
+	{
+		None,
+		Add,
+		Subtract,
+		Multiply,
+		Divide,
+		Equal,
+		Clear
+	}
+
+	public enum CalculatorBorderStyle
+	{
+		Fixed3D,
+		FixedSingle,
+		Popup
+	}
+
+	public enum CalculatorButtonStyle
+	{
+		Normal,
+		Flat,
+		None
+	}
+
+	public enum CalculatorColorScheme
+	{
+		Windows,
+		Dark,
+		Ocean,
+		Plain,
+		Custom
+	}
 }

@@ -99,4 +99,11 @@ namespace BriviNix.ElementsEx
       }
     }
   }
+
+  public enum CustomButtonState
+  {
+    Normal,
+    Pushed,
+    Flyover
+  }
 }

@@ -472,4 +472,24 @@ namespace BriviNix.ElementsEx
             return buffer;
         }
     }
+
+    public enum MeterImageStyle
+    {
+        Stretch,
+        HorizontalSlice,
+        VerticalSlice
+    }
+
+    public enum MeterTextStyle
+    {
+        None,
+        Percentage,
+        Value
+    }
+
+    public enum MeterOrientation
+    {
+        Horizontal,
+        Vertical
+    }
 }

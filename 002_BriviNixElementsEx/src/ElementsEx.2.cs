@@ -29,6 +29,36 @@ namespace BriviNix.ElementsEx
 	}
 	#endregion 
 
+	#region DateTimeFormat
+	/// <summary>
+	/// Determines how a DateTimeStatusPanel formats the current date and time.
+	/// </summary>
+	public enum DateTimeFormat
+	{
+		DateTime,
+		FileTime,
+		FileTimeUtc,
+		LongDateString,
+		LongTimeString,
+		OADate,
+		ShortDateString,
+		ShortTimeString,
+		UniversalTime
+	}
+	#endregion
+
+	#region BackgroundImageDrawStyle
+	/// <summary>
+	/// Determines how a panel draws its background image.
+	/// </summary>
+	public enum BackgroundImageDrawStyle
+	{
+		Tile,
+		Normal,
+		Stretch
+	}
+	#endregion
+
 	#endregion
 	#region StatusBar 
 	/// <summary>

@@ -707,4 +707,10 @@ namespace BriviNix.ElementsEx
 
         #endregion
     }
+
+    public enum LedResizeMode
+    {
+        RetainSegmentSize,
+        RetainRowsAndColumns
+    }
 }

@@ -1072,7 +1072,7 @@ namespace BriviNix.ElementsEx
 
 			//The '55' is a magic number to make the buttons large enough.
 			int itemHeight = 0;
-			if (_Panels[_SelectedPanelIndex].ItemStyle == OutlookBarItemStyle.Large)
+			if (_Panels[_SelectedPanelIndex].ItemStyle == OutlookItemStyle.LargeIcon)
 				itemHeight = 55;
 			else
 				itemHeight = 23;

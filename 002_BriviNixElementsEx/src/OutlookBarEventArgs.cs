@@ -43,4 +43,8 @@ namespace BriviNix.ElementsEx
         }
     }
 
+    public delegate void OutlookBarPanelChangedEventHandler(object sender, OutlookBarPanelChangedEventArgs e);
+    public delegate void OutlookBarItemChangedEventHandler(object sender, OutlookBarItemChangedEventArgs e);
+    public delegate void OutlookBarItemClickEventHandler(object sender, System.Windows.Forms.MouseEventArgs e);
+    public delegate void OutlookBarPanelClickEventHandler(object sender, System.Windows.Forms.MouseEventArgs e);
 }

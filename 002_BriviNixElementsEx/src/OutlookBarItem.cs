@@ -226,4 +226,17 @@ namespace BriviNix.ElementsEx
         
         }
     }
+
+    public enum OutlookItemStyle
+    {
+        LargeIcon,
+        SmallIcon
+    }
+
+    public enum OutlookItemState
+    {
+        Normal,
+        Selected,
+        MouseOver
+    }
 }

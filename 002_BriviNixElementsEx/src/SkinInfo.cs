@@ -830,4 +830,43 @@ namespace BriviNix.ElementsEx
 
 
     }
+
+    /// <summary>
+    /// How an image is tinted before it is drawn.
+    /// </summary>
+    public enum DrawStyle {
+        None,
+        UseImage,
+        Light,
+        LightLight,
+        Dark,
+        DarkDark,
+        Gray,
+        LightGray,
+        LightLightGray,
+        DarkGray,
+        DarkDarkGray
+    }
+
+    /// <summary>
+    /// Which corner pixel of an image gives its transparent colour.
+    /// </summary>
+    public enum TransparentColorSource {
+        UpperLeftPixel,
+        UpperRightPixel,
+        LowerLeftPixel,
+        LowerRightPixel
+    }
+
+    /// <summary>
+    /// The image, transparency, region and state chosen for one focus and hover combination.
+    /// </summary>
+    internal class ImageInfo {
+        public Image BaseImage;
+        public Color TransColor;
+        public TransparentColorSource TransColorSource;
+        public DrawStyle DrawingStyle;
+        public Region Region;
+        public SkinInfo.SkinState State;
+    }
 }

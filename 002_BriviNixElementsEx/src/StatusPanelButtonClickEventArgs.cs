@@ -16,4 +16,6 @@ namespace BriviNix.ElementsEx
 
 		public int PanelIndex{get{return _panelIndex;}}
 	}
+
+	public delegate void StatusPanelButtonClickEventHandler(object sender, StatusPanelButtonClickEventArgs e);
 }

@@ -31,4 +31,6 @@ namespace BriviNix.ElementsEx
 		public Rectangle Rectangle{get{return _rectangle;}set{_rectangle=value;}}
 
 	}
+
+	public delegate void StatusPanelOwnerEventHandler(StatusPanelOwnerEventArgs e);
 }
