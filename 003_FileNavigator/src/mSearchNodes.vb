@@ -112,7 +112,7 @@ Module mSearchNodes
         Dim tnNewFolder As TreeNode
 
         With sSelector
-            fFlags = CType(SHGFI.SHGFI_SYSICONINDEX Or SHGFI.SHGFI_TYPENAME, SHGFI)
+            fFlags = CType(SHGFI.SYSICONINDEX Or SHGFI.TYPENAME, SHGFI)
         End With
 
         'Add a backslash to end if not already there

@@ -76,6 +76,37 @@ Module mWinAPI
   ''' FILE_ATTRIBUTE_DIRECTORY.
   ''' </summary>
   Public Declare Auto Function GetFileAttributes Lib "kernel32.dll" (ByVal lpFileName As String) As Integer
+  ''' <summary>
+  ''' Fills lpBuffer with the roots, each followed by a NUL, and returns the length used.
+  ''' </summary>
+  Public Declare Auto Function GetLogicalDriveStrings Lib "kernel32" Alias "GetLogicalDriveStringsW" (ByVal nBufferLength As Integer, ByVal lpBuffer As String) As Integer
+
+  ''' <summary>
+  ''' The roots joined, three characters each and upper case: "C:\D:\".
+  ''' </summary>
+  Public Function GetLogicalDrives() As String
+    Dim stBuffer As String = Space(MAX_PATH)
+    Dim intLen As Integer = GetLogicalDriveStrings(MAX_PATH, stBuffer)
+    Return UCase(Replace(Left(stBuffer, intLen), vbNullChar, ""))
+  End Function
+
+  ''' <summary>
+  ''' "R" when the root can be read, "N" when it cannot (no media); never throws.
+  ''' </summary>
+  Public Function IsDriveReady(ByVal root As String) As String
+    Try
+      If GetFileAttributes(root) <> -1 Then Return "R"
+    Catch
+    End Try
+    Return "N"
+  End Function
+
+  ''' <summary>
+  ''' Opens fileName in directory with the program the shell associates with it.
+  ''' </summary>
+  Public Sub ExecuteApplication(ByVal hwnd As Integer, ByVal fileName As String, ByVal directory As String)
+    ShellExecute(hwnd, "open", fileName, "", directory, SW_SHOWNORMAL)
+  End Sub
 
 
   Public Enum SHGFI As Integer
@@ -203,7 +234,7 @@ Module mWinAPI
         Public iImage As Int32
       End Structure
 
-      Declare Function SHGetMalloc Lib "shell32" (ByRef ppMalloc As IMalloc) As Int32
+      Declare Function SHGetMalloc Lib "shell32" (<Out()> ByRef ppMalloc As IMalloc) As Int32
       Declare Auto Function SHGetSpecialFolderLocation Lib "shell32" (ByVal hwndOwner As IntPtr, ByVal nFolder As Int32, ByRef ppidl As IntPtr) As Int32
       ''' <summary>
       ''' Path needs room for MAX_PATH characters. The call returns 0 for virtual folders such as My
@@ -221,7 +252,7 @@ Module mWinAPI
     ''' The GUID is IID_IMalloc. The methods must stay in vtable order, and PreserveSig keeps return
     ''' values from being turned into exceptions.
     ''' </summary>
-    <Guid("00000002-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)> Interface IMalloc
+    <ComImport(), Guid("00000002-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)> Interface IMalloc
       <PreserveSig()> Function Alloc(ByVal cb As Int32) As IntPtr
       <PreserveSig()> Function Realloc(ByVal pv As IntPtr, ByVal cb As Int32) As IntPtr
       <PreserveSig()> Sub Free(ByVal pv As IntPtr)
