@@ -282,6 +282,7 @@ namespace BriviNix.ElementsEx
 			}
 			else
 			{
+				panel.HideObjects(false);
 				if (panel.Left + panel.Width >= this.Width - 2)
 				{
 					// crop to right of component

@@ -37,7 +37,7 @@ namespace BriviNix.ElementsEx
         private LedSegment _segment = null;
         private bool _segmentEventHandlersSet = false;
         private Timer _timer;
-        internal string _upperCaseText;
+        internal string _upperCaseText = "";
 
         #endregion
 

@@ -94,6 +94,7 @@ namespace BriviNix.ElementsEx
 		public void Insert(int index, BaseStatusPanel value)
 		{
 			base.Insert(index,value);
+			value.Collection = this;
 			value.PanelChanged += new EventHandler((Owner as StatusBar).OnPanelChanged);
 		} 
 

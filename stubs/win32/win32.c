@@ -13,6 +13,7 @@
 #include <ctype.h>
 #include <unistd.h>
 #include <sys/stat.h>
+#include <dlfcn.h>
 
 #define ROOT "/.\\"
 #define DRIVE_NO_ROOT_DIR 1
@@ -227,6 +228,43 @@ int DestroyIcon(int hIcon)
 void *GetActiveWindow(void)
 {
 	return NULL;
+}
+
+#define VK_CAPITAL 0x14
+#define VK_NUMLOCK 0x90
+#define VK_SCROLL 0x91
+
+/* The toggle state (low bit) of Caps, Num and Scroll Lock, read from the X server's keyboard
+ * indicators (libX11 loaded at run time); 0 for other keys or without a display. */
+short GetKeyState(int keyCode)
+{
+	static void *x11, *display;
+	static void *(*open_display)(const char *);
+	static unsigned long (*intern_atom)(void *, const char *, int);
+	static int (*named_indicator)(void *, unsigned long, int *, int *, void *, void *);
+	const char *name;
+	int on = 0;
+	switch (keyCode) {
+	case VK_CAPITAL: name = "Caps Lock"; break;
+	case VK_NUMLOCK: name = "Num Lock"; break;
+	case VK_SCROLL: name = "Scroll Lock"; break;
+	default: return 0;
+	}
+	if (!x11) {
+		x11 = dlopen("libX11.so.6", RTLD_LAZY);
+		if (!x11)
+			return 0;
+		open_display = (void *(*)(const char *))dlsym(x11, "XOpenDisplay");
+		intern_atom = (unsigned long (*)(void *, const char *, int))dlsym(x11, "XInternAtom");
+		named_indicator = (int (*)(void *, unsigned long, int *, int *, void *, void *))dlsym(x11, "XkbGetNamedIndicator");
+	}
+	if (!display && open_display)
+		display = open_display(NULL);
+	if (!display || !intern_atom || !named_indicator)
+		return 0;
+	if (!named_indicator(display, intern_atom(display, name, 0), NULL, &on, NULL, NULL))
+		return 0;
+	return on ? 1 : 0;
 }
 
 /* ---- mpr: no network-drive dialogs here ---- */
