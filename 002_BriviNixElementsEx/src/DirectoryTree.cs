@@ -583,8 +583,8 @@ namespace BriviNix.ElementsEx
                 // Worked example: for "C:\Users\Bob\a.txt" the root is "C:\", which equals the
                 // drive node's Text, and the remainder "Users\Bob\a.txt" splits into three names.
                 // With findParentOf only "Users" and "Bob" are walked.
-                string subpath = fullPath.Replace(root, string.Empty);
-                string[] subNames = subpath.Split('\\');
+                string subpath = fullPath.Substring(root.Length);
+                string[] subNames = subpath.Split(Path.DirectorySeparatorChar);
                 bool searching;
 
                 // A path equal to its root leaves an empty remainder, which splits into one empty
@@ -791,7 +791,7 @@ namespace BriviNix.ElementsEx
                     foundNode.RefreshRequired = true;
                     if (foundNode.IsExpanded)
                     {
-                        this.Invoke(populateInvoker, new object[] {foundNode, true});
+                        this.Invoke(populateInvoker);
                     }
                 }
             }
@@ -819,7 +819,7 @@ namespace BriviNix.ElementsEx
             
             if (changedNode != null)
             {
-                string[] names = e.Name.Split('\\');
+                string[] names = e.Name.Split(Path.DirectorySeparatorChar);
                 changedNode.Text = names[names.Length-1];
             }
         }

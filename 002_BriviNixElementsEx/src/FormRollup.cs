@@ -464,9 +464,8 @@ namespace BriviNix.ElementsEx
 						// records Normal during the switch.
 						formState = FormWindowState.Maximized;
 					}
-					// The system clamps the height to the window's minimum size, which leaves the
-					// title bar visible.
-					_connectedForm.Height = 0;
+					// Only the title bar and borders are left visible.
+					_connectedForm.Height -= _connectedForm.ClientSize.Height;
 					ChangeSystemMenuItemText("Roll Down");
 					_rolledUp = true;
 					if (Host!=null) Host.OnRollUp();
@@ -492,9 +491,10 @@ namespace BriviNix.ElementsEx
 				}
 				else if (_connectedForm.WindowState == FormWindowState.Normal)
 				{
-					// A later resize in Normal state clears the flag. RollUp sets _rolledUp only
-					// after its own height change, so that change does not clear it.
-					if (RolledUp) _rolledUp = false;
+					// A later resize in Normal state that opens the client area clears the flag.
+					// RollUp's own height change leaves only the caption, even when the window
+					// system reports it later (X11 does), so that change does not clear it.
+					if (RolledUp && _connectedForm.ClientSize.Height > 1) _rolledUp = false;
 					formState = FormWindowState.Normal;
 				}
 			}

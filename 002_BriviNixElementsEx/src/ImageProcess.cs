@@ -202,26 +202,26 @@ namespace BriviNix.ElementsEx
                colormatrix.Matrix22 = .7f;
                break;
             case DrawStyle.DarkDarkGray:
-               colormatrix.Matrix00 = _darkDarkValue;
-               colormatrix.Matrix01 = _darkDarkValue;
-               colormatrix.Matrix02 = _darkDarkValue;
-               colormatrix.Matrix10 = _darkDarkValue;
-               colormatrix.Matrix11 = _darkDarkValue;
-               colormatrix.Matrix12 = _darkDarkValue;
-               colormatrix.Matrix20 = _darkDarkValue;
-               colormatrix.Matrix21 = _darkDarkValue;
-               colormatrix.Matrix22 = _darkDarkValue;
+               colormatrix.Matrix00 = _darkDarkGrayValue;
+               colormatrix.Matrix01 = _darkDarkGrayValue;
+               colormatrix.Matrix02 = _darkDarkGrayValue;
+               colormatrix.Matrix10 = _darkDarkGrayValue;
+               colormatrix.Matrix11 = _darkDarkGrayValue;
+               colormatrix.Matrix12 = _darkDarkGrayValue;
+               colormatrix.Matrix20 = _darkDarkGrayValue;
+               colormatrix.Matrix21 = _darkDarkGrayValue;
+               colormatrix.Matrix22 = _darkDarkGrayValue;
                break;
             case DrawStyle.LightLightGray:
-               colormatrix.Matrix00 = _lightLightValue;
-               colormatrix.Matrix01 = _lightLightValue;
-               colormatrix.Matrix02 = _lightLightValue;
-               colormatrix.Matrix10 = _lightLightValue;
-               colormatrix.Matrix11 = _lightLightValue;
-               colormatrix.Matrix12 = _lightLightValue;
-               colormatrix.Matrix20 = _lightLightValue;
-               colormatrix.Matrix21 = _lightLightValue;
-               colormatrix.Matrix22 = _lightLightValue;
+               colormatrix.Matrix00 = _lightLightGrayValue;
+               colormatrix.Matrix01 = _lightLightGrayValue;
+               colormatrix.Matrix02 = _lightLightGrayValue;
+               colormatrix.Matrix10 = _lightLightGrayValue;
+               colormatrix.Matrix11 = _lightLightGrayValue;
+               colormatrix.Matrix12 = _lightLightGrayValue;
+               colormatrix.Matrix20 = _lightLightGrayValue;
+               colormatrix.Matrix21 = _lightLightGrayValue;
+               colormatrix.Matrix22 = _lightLightGrayValue;
                break;
          }
          attributes.SetColorMatrix(colormatrix);

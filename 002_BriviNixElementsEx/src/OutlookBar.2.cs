@@ -39,6 +39,7 @@ namespace BriviNix.ElementsEx
 		public void Insert(int index, OutlookBarPanel value)
 		{
 			base.Insert(index, value);
+			value.Collection = this;
 		}
 
 		public void AddRange(OutlookBarPanel[] values)
@@ -119,6 +120,7 @@ namespace BriviNix.ElementsEx
 		public void Insert(int index, OutlookBarItem value)
 		{
 			base.Insert(index, value);
+			value.Collection = this;
 		}
 
 		public void AddRange(OutlookBarItem[] values)

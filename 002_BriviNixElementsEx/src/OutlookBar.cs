@@ -590,7 +590,7 @@ namespace BriviNix.ElementsEx
 					{
 						OutlookBarItem item = children[i] as OutlookBarItem;
 
-						if ( (_SelectedItemIndex == i) && (_PersistentItemSelection == true || _MouseDown ==  true) )												
+						if ( (SelectedItem == item) && (_PersistentItemSelection == true || _MouseDown ==  true) )												
 							item.PaintSelf(bmpGraphics, OutlookItemState.Selected);																							
 						else
 							item.PaintSelf(bmpGraphics, OutlookItemState.Normal);

@@ -14,6 +14,7 @@
 #include <unistd.h>
 #include <sys/stat.h>
 #include <dlfcn.h>
+#include <sys/syscall.h>
 
 #define ROOT "/.\\"
 #define DRIVE_NO_ROOT_DIR 1
@@ -96,6 +97,11 @@ int GetFileAttributes(const char *fileName)
 		attributes |= FILE_ATTRIBUTE_HIDDEN;
 	free(p);
 	return attributes ? attributes : FILE_ATTRIBUTE_NORMAL;
+}
+
+int GetCurrentThreadId(void)
+{
+	return (int)syscall(SYS_gettid);
 }
 
 /* ---- shell32 ---- */
@@ -265,6 +271,51 @@ short GetKeyState(int keyCode)
 	if (!named_indicator(display, intern_atom(display, name, 0), NULL, &on, NULL, NULL))
 		return 0;
 	return on ? 1 : 0;
+}
+
+/* X11 has no Windows hook chain: a handle that is never called. */
+int SetWindowsHookEx(int idHook, void *lpfn, int hmod, int dwThreadId)
+{
+	static int next_hook;
+	(void)idHook; (void)lpfn; (void)hmod; (void)dwThreadId;
+	return ++next_hook;
+}
+
+int UnhookWindowsHookEx(int hhk)
+{
+	(void)hhk;
+	return 1;
+}
+
+int CallNextHookEx(int hhk, int nCode, int wParam, int lParam)
+{
+	(void)hhk; (void)nCode; (void)wParam; (void)lParam;
+	return 0;
+}
+
+/* No window menu here: a handle, and success for its changes. */
+int GetSystemMenu(int hWnd, int bRevert)
+{
+	(void)bRevert;
+	return hWnd ? hWnd : 1;
+}
+
+int AppendMenu(int hMenu, int wFlags, int wIDNewItem, const char *lpNewItem)
+{
+	(void)hMenu; (void)wFlags; (void)wIDNewItem; (void)lpNewItem;
+	return 1;
+}
+
+int ModifyMenu(int hMenu, int uPosition, int uFlags, int uIDNewItem, const char *lpNewItem)
+{
+	(void)hMenu; (void)uPosition; (void)uFlags; (void)uIDNewItem; (void)lpNewItem;
+	return 1;
+}
+
+int DeleteMenu(int hMenu, int uPosition, int uFlags)
+{
+	(void)hMenu; (void)uPosition; (void)uFlags;
+	return 1;
 }
 
 /* ---- mpr: no network-drive dialogs here ---- */
