@@ -1,6 +1,9 @@
+Imports System.Configuration
+Imports System.Data.SqlClient
+
 ''' <summary>
-''' A contact form bound to a DataTable through DataCentricUI: the toolbar moves, edits, validates
-''' and saves rows.
+''' A contact form bound through DataCentricUI to the Contacts table of the SQL Server named in
+''' App.config: the toolbar loads, moves, edits, validates and saves rows.
 ''' </summary>
 Public Class ExampleForm
     Inherits Form
@@ -11,10 +14,11 @@ Public Class ExampleForm
     Private Validation As New ValidationManager
     Private TextValidator As New TextboxValidator
     Private Required As New RequiredValidator
-    Private Contacts As New DataTable("Contacts")
+    Private Adapter As New SqlDataAdapter
 
     Private txtName As New TextBox
     Private txtAge As New TextBox
+    Private txtRating As New TextBox
     Private lblId As New Label
     Private chkActive As New CheckBox
     Private cboCity As New ComboBox
@@ -29,18 +33,7 @@ Public Class ExampleForm
 
     Public Sub New()
         Text = "DataCentricUI example"
-        ClientSize = New Size(460, 330)
-
-        Contacts.Columns.Add("Id", GetType(Integer))
-        Contacts.Columns.Add("Name", GetType(String))
-        Contacts.Columns.Add("Age", GetType(Integer))
-        Contacts.Columns.Add("Active", GetType(Boolean))
-        Contacts.Columns.Add("City", GetType(String))
-        Contacts.Columns.Add("Joined", GetType(Date))
-        Contacts.Columns.Add("Level", GetType(String))
-        Contacts.Rows.Add(1, "Ada Byron", 36, True, "LDN", #12/10/1815#, "B")
-        Contacts.Rows.Add(2, "Alan Turing", 41, False, "MAN", #6/23/1912#, "A")
-        Contacts.Rows.Add(3, "Grace Hopper", 85, True, "NYC", #12/9/1906#, "C")
+        ClientSize = New Size(460, 340)
 
         Dim cities As New DataTable
         cities.Columns.Add("Code", GetType(String))
@@ -60,6 +53,7 @@ Public Class ExampleForm
         Place(New Label With {.Text = "City"}, cboCity, 160, "cboCity")
         Place(New Label With {.Text = "Joined"}, dtpJoined, 190, "dtpJoined")
         Place(New Label With {.Text = "Level"}, pnlLevel, 220, "pnlLevel")
+        Place(New Label With {.Text = "Rating"}, txtRating, 250, "txtRating")
         lblId.Name = "lblId"
         chkActive.ThreeState = True
         pnlLevel.Size = New Size(240, 26)
@@ -74,6 +68,7 @@ Public Class ExampleForm
         Provider.SetDataField(cboCity, "City")
         Provider.SetDataField(dtpJoined, "Joined")
         Provider.SetDataField(pnlLevel, "Level")
+        Provider.SetDataField(txtRating, "Rating")
 
         TextValidator.SetRequired(txtName, True)
         TextValidator.SetDisplayName(txtName, "Name")
@@ -82,13 +77,15 @@ Public Class ExampleForm
         TextValidator.SetDisplayName(txtAge, "Age")
         TextValidator.SetMinValue(txtAge, "18")
         TextValidator.SetMaxValue(txtAge, "120")
+        TextValidator.SetDataType(txtRating, DataTypeConstants.DoubleType)
+        TextValidator.SetDisplayName(txtRating, "Rating")
         TextValidator.ErrorProvider = New ErrorProvider
         Required.SetRequired(chkActive, True)
         Required.SetDisplayName(chkActive, "Active")
         Validation.TextboxValidator = TextValidator
         Validation.RequiredValidator = Required
 
-        lblSummary.SetBounds(10, 255, 440, 70)
+        lblSummary.SetBounds(10, 280, 440, 55)
         lblSummary.ForeColor = Color.DarkRed
         Controls.Add(lblSummary)
         Controls.Add(Toolbar)
@@ -96,8 +93,23 @@ Public Class ExampleForm
         Fields.AddContainer(Me, Provider)
         Toolbar.FieldManager = Fields
         Toolbar.ValidationManager = Validation
-        Fields.DataTable = Contacts
-        Fields.FillControls()
+
+        Dim connection As New SqlConnection(ConfigurationManager.ConnectionStrings("Contacts").ConnectionString)
+        Adapter.SelectCommand = New SqlCommand("SELECT Id, Name, Age, Active, City, Joined, Level, Rating FROM Contacts ORDER BY Id", connection)
+        Adapter.UpdateCommand = New SqlCommand("UPDATE Contacts SET Name = @Name, Age = @Age, Active = @Active, City = @City, Joined = @Joined, Level = @Level, Rating = @Rating WHERE Id = @Id", connection)
+        Adapter.InsertCommand = New SqlCommand("INSERT INTO Contacts (Id, Name, Age, Active, City, Joined, Level, Rating) VALUES (@Id, @Name, @Age, @Active, @City, @Joined, @Level, @Rating)", connection)
+        For Each command As SqlCommand In New SqlCommand() {Adapter.UpdateCommand, Adapter.InsertCommand}
+            command.Parameters.Add("@Id", SqlDbType.Int, 0, "Id")
+            command.Parameters.Add("@Name", SqlDbType.NVarChar, 50, "Name")
+            command.Parameters.Add("@Age", SqlDbType.Int, 0, "Age")
+            command.Parameters.Add("@Active", SqlDbType.Bit, 0, "Active")
+            command.Parameters.Add("@City", SqlDbType.NVarChar, 10, "City")
+            command.Parameters.Add("@Joined", SqlDbType.DateTime, 0, "Joined")
+            command.Parameters.Add("@Level", SqlDbType.NVarChar, 1, "Level")
+            command.Parameters.Add("@Rating", SqlDbType.Float, 0, "Rating")
+        Next
+        Toolbar.SQLDataAdapter = Adapter
+        Toolbar.LoadData()
     End Sub
 
     Private Sub Place(ByVal caption As Label, ByVal ctl As Control, ByVal top As Integer, ByVal name As String)
@@ -109,12 +121,16 @@ Public Class ExampleForm
         Controls.Add(ctl)
     End Sub
 
+    ''' <summary>
+    ''' Writes what the toolbar's Save and New put into the table back to the database.
+    ''' </summary>
     Private Sub Toolbar_ActionFinished(ByVal sender As Object, ByVal e As EventArgs) Handles Toolbar.ActionFinished
         lblSummary.Text = Validation.ValidationSummary
+        Toolbar.SaveData()
     End Sub
 
     Private Sub Toolbar_NewRowRequested(ByVal sender As Object, ByVal e As NewRowEventArgs) Handles Toolbar.NewRowRequested
-        e.NewRow("Id") = Contacts.Rows.Count + 1
+        e.NewRow("Id") = CInt(Fields.DataTable.Compute("MAX(Id)", "")) + 1
         e.NewRow("Name") = "New contact"
         e.NewRow("Active") = False
     End Sub
