@@ -21,6 +21,8 @@ Public Class ValidationTests
             Assert.Equal("Name is required", f.Validation.GetErrorMessage(f.txtName))
             f.txtName.Text = "R2D2"
             Assert.Equal("**Entry in textbox Name does not match the required pattern**", f.Validation.GetErrorMessage(f.txtName))
+            f.txtAge.Text = "old"
+            Assert.Equal("**Entry in textbox Age can't be converted to type Int32**", f.Validation.GetErrorMessage(f.txtAge))
             f.txtAge.Text = "12"
             Assert.Equal("**Entry in textbox Age is lower than the minimum value**", f.Validation.GetErrorMessage(f.txtAge))
             f.txtAge.Text = "130"

@@ -19,8 +19,7 @@ namespace RemotePlayer
     {
         public enum PlayerEventType
         {
-            OnStart,
-            OnStop
+            OnStart
         }
 
         [Serializable]

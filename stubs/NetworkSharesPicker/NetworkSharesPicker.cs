@@ -10,9 +10,7 @@ namespace NetworkSharesPicker
 	public enum ShareType
 	{
 		DiskDrive,
-		PrintQueue,
-		Device,
-		IPC
+		PrintQueue
 	}
 
 	public class Share
