@@ -106,13 +106,21 @@ namespace BP2X.ServerPlugins.Tests
         {
             // the dialog lists the tags from the host program's folder, here the test host's
             String tagsListing = Path.Combine(Application.StartupPath, "tagslisting.txt");
-            if (!File.Exists(tagsListing))
+            bool placed = !File.Exists(tagsListing);
+            if (placed)
                 File.Copy(Path.Combine(_folder, "tagslisting.txt"), tagsListing);
             Directory.CreateDirectory(Path.Combine(_server.Root, "first"));
             Directory.CreateDirectory(Path.Combine(_server.Root, "second"));
-
-            Assert.Contains("{%Performer%}", Configure("first"));
-            Configure("second");
+            try
+            {
+                Assert.Contains("{%Performer%}", Configure("first"));
+                Configure("second");
+            }
+            finally
+            {
+                if (placed)
+                    File.Delete(tagsListing);
+            }
 
             ExeConfigurationFileMap m = new ExeConfigurationFileMap { ExeConfigFilename = Path.Combine(_folder, "NowPlayingWebExportPlugin.config") };
             NowPlayingWebExportPluginSettings saved = (NowPlayingWebExportPluginSettings)ConfigurationManager.OpenMappedExeConfiguration(m, ConfigurationUserLevel.None).GetSection("NowPlayingWebExportPluginSettings");
