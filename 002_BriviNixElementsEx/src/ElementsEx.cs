@@ -18,6 +18,14 @@ namespace BriviNix.ElementsEx
 		public ElementsEx()
 		{
 		}
+
+		/// <summary>
+		/// The product and the library's version, as the Version properties show them.
+		/// </summary>
+		internal static string VersionText
+		{
+			get { return String.Format("{0} {1}", ProductName, typeof(ElementsEx).Assembly.GetName().Version); }
+		}
 	}
 
 	/// <summary>
@@ -42,7 +50,7 @@ namespace BriviNix.ElementsEx
 		[Editor(typeof(Design.VersionEditor), typeof(UITypeEditor))]
 		public string Version
 		{
-			get { return String.Format("{0} {1}", ElementsEx.ProductName, GetType().Assembly.GetName().Version); }
+			get { return ElementsEx.VersionText; }
 		}
 
 		/// <summary>
@@ -50,12 +58,7 @@ namespace BriviNix.ElementsEx
 		/// </summary>
 		public Form FindImmediateForm()
 		{
-			Control parent = Parent;
-			while (parent != null && !(parent is Form))
-			{
-				parent = parent.Parent;
-			}
-			return parent as Form;
+			return FindForm();
 		}
 	}
 
@@ -68,7 +71,7 @@ namespace BriviNix.ElementsEx
 		[Editor(typeof(Design.VersionEditor), typeof(UITypeEditor))]
 		public string Version
 		{
-			get { return String.Format("{0} {1}", ElementsEx.ProductName, GetType().Assembly.GetName().Version); }
+			get { return ElementsEx.VersionText; }
 		}
 	}
 

@@ -66,9 +66,7 @@ namespace Syralix.FTPClient
 			using (FileStream fs = File.OpenRead(localFile))
 			using (TcpClient dataConnection = new TcpClient(szHost, iDataPort))
 			{
-				szReply = SendCommand("STOR " + remoteFile);
-				if (ReplyCode(szReply) != 125 && ReplyCode(szReply) != 150)
-					throw new FTPClientException(szReply);
+				ExpectReply(SendCommand("STOR " + remoteFile), 125, 150);
 				
 				using (NetworkStream dataStream = dataConnection.GetStream())
 					fs.CopyTo(dataStream);

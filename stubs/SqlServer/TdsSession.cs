@@ -51,7 +51,10 @@ namespace SqlServerStandIn
                     {
                         case PreLogin: Send(PreLoginResponse()); break;
                         case Login7: Send(LoginResponse()); break;
-                        case SqlBatch: Send(Execute(Encoding.Unicode.GetString(message, SkipHeaders(message), message.Length - SkipHeaders(message)), null, false)); break;
+                        case SqlBatch:
+                            int text = SkipHeaders(message);
+                            Send(Execute(Encoding.Unicode.GetString(message, text, message.Length - text), null, false));
+                            break;
                         case Rpc: Send(ExecuteRpc(message)); break;
                         case Attention: Send(new TokenWriter().Done(Done, DoneAttention, 0).ToArray()); break;
                     }
