@@ -252,7 +252,8 @@ Public Class FieldManager
 
         ' Click, MouseUp and KeyUp cover every control type, including check boxes that have no
         ' change event hooked here. Each of these events triggers a dirty check. A click on a
-        ' radio button raises none of its panel's events, so the buttons' CheckedChanged is hooked.
+        ' radio button raises none of its panel's events, so the buttons' CheckedChanged is hooked;
+        ' a date picked from a picker's calendar raises only its ValueChanged.
         AddHandler ctlField.Click, AddressOf CommonHandler
         AddHandler ctlField.MouseUp, AddressOf MouseUpHandler
         AddHandler ctlField.KeyUp, AddressOf KeyUpHandler
@@ -262,6 +263,8 @@ Public Class FieldManager
                 If TypeOf rdo Is System.Windows.Forms.RadioButton Then AddHandler CType(rdo, System.Windows.Forms.RadioButton).CheckedChanged, AddressOf CommonHandler
             Next
         End If
+
+        If TypeOf ctlField Is System.Windows.Forms.DateTimePicker Then AddHandler CType(ctlField, System.Windows.Forms.DateTimePicker).ValueChanged, AddressOf CommonHandler
 
         If TypeOf ctlField Is System.Windows.Forms.TextBox Then
             Dim tb As System.Windows.Forms.TextBox = CType(ctlField, System.Windows.Forms.TextBox)

@@ -21,25 +21,28 @@ Public Class BoundForm
     Public ReadOnly pnlLevel As New Panel With {.Name = "pnlLevel", .Top = 130, .Height = 30, .Width = 250}
     Public ReadOnly rdoA As New RadioButton With {.Name = "rdoA", .Tag = "A", .Left = 0, .Width = 60}
     Public ReadOnly rdoB As New RadioButton With {.Name = "rdoB", .Tag = "B", .Left = 70, .Width = 60}
+    Public ReadOnly dtpJoined As New DateTimePicker With {.Name = "dtpJoined", .Top = 170}
 
     Public Sub New(ByVal withRows As Boolean)
         Table.Columns.Add("Name", GetType(String))
         Table.Columns.Add("Age", GetType(Integer))
         Table.Columns.Add("Active", GetType(Boolean))
         Table.Columns.Add("Level", GetType(String))
+        Table.Columns.Add("Joined", GetType(Date))
         If withRows Then
-            Table.Rows.Add("Ada", 36, True, "A")
-            Table.Rows.Add("Alan", 41, False, "B")
-            Table.Rows.Add("Grace", 85, True, "A")
+            Table.Rows.Add("Ada", 36, True, "A", New Date(1815, 12, 10))
+            Table.Rows.Add("Alan", 41, False, "B", New Date(1912, 6, 23))
+            Table.Rows.Add("Grace", 85, True, "A", New Date(1906, 12, 9))
         End If
 
         pnlLevel.Controls.Add(rdoA)
         pnlLevel.Controls.Add(rdoB)
-        Controls.AddRange(New Control() {txtName, txtAge, chkActive, pnlLevel, Toolbar})
+        Controls.AddRange(New Control() {txtName, txtAge, chkActive, pnlLevel, dtpJoined, Toolbar})
         Provider.SetDataField(txtName, "Name")
         Provider.SetDataField(txtAge, "Age")
         Provider.SetDataField(chkActive, "Active")
         Provider.SetDataField(pnlLevel, "Level")
+        Provider.SetDataField(dtpJoined, "Joined")
         Validation.TextboxValidator = TextValidator
         Validation.RequiredValidator = Required
 

@@ -60,6 +60,20 @@ Public Class DataToolbarTests
     End Sub
 
     <Fact>
+    Public Sub PickingADateMarksTheFormDirty()
+        Using f As New BoundForm(True)
+            Dim states As New List(Of Boolean)
+            AddHandler f.Fields.DirtyChanged, Sub(s, e) states.Add(e.Dirty)
+            ' the calendar sets Value and raises only ValueChanged
+            f.dtpJoined.Value = New Date(1815, 12, 12)
+            Assert.Equal({True}, states.ToArray())
+            Assert.True(f.Button("btnSave").Enabled)
+            f.Click("btnSave")
+            Assert.Equal(New Date(1815, 12, 12), f.Table.Rows(0)("Joined"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MoveWithUnsavedChangesAsksAndCancelStays()
         Using f As New BoundForm(True)
             f.txtName.Text = "Changed"
