@@ -317,7 +317,7 @@ Partial Public Class NavA
 		Dim UNCPath As String = String.Concat(EXPLORER_PATH, cFileList.FocusedItem.Text)
 
 		If System.IO.Directory.Exists(UNCPath) Then
-			p_UNC_PATH = UNCPath & "\"
+			p_UNC_PATH = UNCPath
 		Else
 			RaiseEvent FileSelectionChanged(UNCPath)
 		End If

@@ -67,7 +67,10 @@ Module mWinAPI
   ''' Expects a root such as "C:\" and returns one of the DRIVE_ constants above.
   ''' </summary>
   Public Declare Auto Function GetDriveType Lib "kernel32" Alias "GetDriveTypeW" (ByVal nDrive As String) As Integer
-  Public Declare Auto Function SHGetFileInfo Lib "shell32.dll" (ByVal pszPath As String, ByVal dwFileAttributes As Integer, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, ByVal uFlags As Integer) As IntPtr
+  ''' <summary>
+  ''' pszPath goes as a plain string, so Nothing (vbNullString) reaches the DLL as NULL.
+  ''' </summary>
+  Public Declare Auto Function SHGetFileInfo Lib "shell32.dll" (<MarshalAs(UnmanagedType.LPTStr)> ByVal pszPath As String, ByVal dwFileAttributes As Integer, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, ByVal uFlags As Integer) As IntPtr
   Public Declare Auto Function SendMessage Lib "user32" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
   Public Declare Auto Function WNetConnectionDialog Lib "mpr.dll" (ByVal hwnd As Integer, ByVal dwType As Integer) As Integer
   Public Declare Auto Function WNetDisconnectDialog Lib "mpr.dll" (ByVal hwnd As Integer, ByVal dwType As Integer) As Integer

@@ -48,8 +48,12 @@ Public Class NavATests
         Return List.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = name)
     End Function
 
+    ''' <summary>
+    ''' As a user's double-click: its first click selects the item, then DoubleClick is raised.
+    ''' </summary>
     Private Sub DoubleClick(ByVal name As String)
         Item(name).Focused = True
+        Item(name).Selected = True
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(List, {EventArgs.Empty})
     End Sub
 
@@ -97,7 +101,7 @@ Public Class NavATests
     End Sub
 
     <Fact>
-    Public Sub SingleClicksReportAFileAndSelectAFolderInTheTree()
+    Public Sub SingleClicksReportAFileAndLeaveFoldersToTheDoubleClick()
         Dim changed As String = Nothing
         AddHandler Nav.FileSelectionChanged, Sub(p) changed = p
         Nav.p_UNC_PATH = WindowsFolder
@@ -109,7 +113,18 @@ Public Class NavATests
 
         Item("beta").Focused = True
         Item("beta").Selected = True
-        Assert.Equal("beta", Tree.SelectedNode.Text)
-        Assert.Equal(WindowsFolder & "beta\", Nav.p_UNC_PATH)
+        Assert.Equal(WindowsFolder, Nav.p_UNC_PATH)
+        Assert.Equal({"Up Dir..", "alpha", "beta", "data.csv", "notes.txt"}, Names())
+        Assert.Equal(WindowsFolder & "notes.txt", changed)
+    End Sub
+
+    <Fact>
+    Public Sub IconSizeCommandsKeepTheListFilled()
+        Nav.p_UNC_PATH = WindowsFolder
+        For Each command As String In {"LARGE_ICONS", "SMALL_ICONS"}
+            Assert.Equal("", Nav.p_SET_FILELIST_ICONS(command))
+            Assert.Equal("", Nav.p_SET_TREEVIEW_ICONS(command))
+            Assert.Equal({"Up Dir..", "alpha", "beta", "data.csv", "notes.txt"}, Names())
+        Next
     End Sub
 End Class

@@ -83,20 +83,26 @@ namespace NetworkSharesPicker
 			_shares.Add(new Share(section, path, printable ? ShareType.PrintQueue : ShareType.DiskDrive));
 		}
 
-		/// <summary>"\\SERVER\share" for a path a disk share of this machine holds, else the path itself.</summary>
+		/// <summary>"\\SERVER\share" for a path a disk share of this machine holds (the share with the
+		/// longest matching path), else the path itself.</summary>
 		public static string PathToUnc(string path)
 		{
+			string unc = path;
+			int longest = -1;
 			foreach (Share share in GetShares(Environment.MachineName))
 			{
-				if (share.ShareType != ShareType.DiskDrive)
-					continue;
 				string root = share.Path.TrimEnd('/');
+				if (share.ShareType != ShareType.DiskDrive || root.Length <= longest)
+					continue;
 				if (path == share.Path || path.TrimEnd('/') == root)
-					return @"\\" + Environment.MachineName + @"\" + share.Name;
-				if (path.StartsWith(root + "/"))
-					return @"\\" + Environment.MachineName + @"\" + share.Name + @"\" + path.Substring(root.Length + 1).Replace('/', '\\');
+					unc = @"\\" + Environment.MachineName + @"\" + share.Name;
+				else if (path.StartsWith(root + "/"))
+					unc = @"\\" + Environment.MachineName + @"\" + share.Name + @"\" + path.Substring(root.Length + 1).Replace('/', '\\');
+				else
+					continue;
+				longest = root.Length;
 			}
-			return path;
+			return unc;
 		}
 
 		public IEnumerator GetEnumerator()
