@@ -39,7 +39,11 @@ namespace BriviNix.ElementsEx
          this.Width = cDefCalcWidth;
          this.Height = cDefCalcHeight;
          TopLevel = true;
+         // no border or caption, as the WS_POPUP style alone gives
+         FormBorderStyle = FormBorderStyle.None;
          _calc = calc;
+         // made first, so that the calculator, whose handle exists already, is placed in it
+         CreateHandle();
          _calc.Parent = this;
          Owner = owner;
          _edit = edit;
@@ -60,8 +64,7 @@ namespace BriviNix.ElementsEx
                WS_EX_TOOLWINDOW |
                WS_EX_TOPMOST;
             cp.Style =
-               unchecked((int)(WS_POPUP |
-               WS_CHILD));
+               unchecked((int)WS_POPUP);
             return cp;
          }
       }
@@ -75,6 +78,8 @@ namespace BriviNix.ElementsEx
          _calc.Visible = this.Visible;
          if (this.Visible)
          {
+            // placed here too, as a window that no window manager activates gets no OnActivated
+            Location = new System.Drawing.Point(_popLeft, _popTop);
             Activate();
          }
          else

@@ -186,7 +186,7 @@ namespace BriviNix.ElementsEx
                     // max. Example: min 0, Maximum set to -10 gives min -110.
                     if (value < _minValue)
                         _minValue = value - 100;
-                    Value = _value; // if over range, will be reset to retain in range.
+                    _value = System.Math.Min(System.Math.Max(_value, _minValue), _maxValue); // if over range, will be reset to retain in range.
                     this.Invalidate();
                 }
             }
@@ -207,7 +207,7 @@ namespace BriviNix.ElementsEx
                     // Minimum set to 150 gives max 250.
                     if (value > _maxValue)
                         _maxValue = value + 100;
-                    Value = _value; // if over range, will be reset to retain in range.
+                    _value = System.Math.Min(System.Math.Max(_value, _minValue), _maxValue); // if over range, will be reset to retain in range.
                     this.Invalidate();
                 }
             }

@@ -180,15 +180,15 @@ namespace BriviNix.ElementsEx
                colormatrix.Matrix22 = .5f;
                break;
             case DrawStyle.DarkGray:
-               colormatrix.Matrix00 = .3f;
-               colormatrix.Matrix01 = .3f;
-               colormatrix.Matrix02 = .3f;
-               colormatrix.Matrix10 = .3f;
-               colormatrix.Matrix11 = .3f;
-               colormatrix.Matrix12 = .3f;
-               colormatrix.Matrix20 = .3f;
-               colormatrix.Matrix21 = .3f;
-               colormatrix.Matrix22 = .3f;
+               colormatrix.Matrix00 = _darkGrayValue;
+               colormatrix.Matrix01 = _darkGrayValue;
+               colormatrix.Matrix02 = _darkGrayValue;
+               colormatrix.Matrix10 = _darkGrayValue;
+               colormatrix.Matrix11 = _darkGrayValue;
+               colormatrix.Matrix12 = _darkGrayValue;
+               colormatrix.Matrix20 = _darkGrayValue;
+               colormatrix.Matrix21 = _darkGrayValue;
+               colormatrix.Matrix22 = _darkGrayValue;
                break;
             case DrawStyle.LightGray:
                colormatrix.Matrix00 = .6f;

@@ -403,7 +403,9 @@ namespace BriviNix.ElementsEx
                         _segmentEventHandlersSet = true;
                     }
 
+                    this._changingSegmentSize = true;
                     this.CalcSize();
+                    this._changingSegmentSize = false;
                     Invalidate();
                 }
             }

@@ -849,13 +849,14 @@ namespace BriviNix.ElementsEx
     }
 
     /// <summary>
-    /// Which corner pixel of an image gives its transparent colour.
+    /// Which corner pixel of an image gives its transparent colour; Custom keeps the colour given.
     /// </summary>
     public enum TransparentColorSource {
         UpperLeftPixel,
         UpperRightPixel,
         LowerLeftPixel,
-        LowerRightPixel
+        LowerRightPixel,
+        Custom
     }
 
     /// <summary>

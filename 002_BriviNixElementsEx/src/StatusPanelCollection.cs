@@ -68,27 +68,29 @@ namespace BriviNix.ElementsEx
 
 		public void Remove(BaseStatusPanel value)
 		{
-			value.HideObjects(true);
 			base.Remove(value);
+			value.HideObjects(true);
 			value.PanelChanged -= new EventHandler((Owner as StatusBar).OnPanelChanged);
 			value.Dispose();
 		} 
 
 		public override void Remove(object value)
 		{
-			(value as BaseStatusPanel).HideObjects(true);
 			base.Remove(value);
+			(value as BaseStatusPanel).HideObjects(true);
 			(value as BaseStatusPanel).PanelChanged -= new EventHandler((Owner as StatusBar).OnPanelChanged);
 			(value as BaseStatusPanel).Dispose();
 		}  
 
 		public override void Clear()
 		{
-			foreach(BaseStatusPanel panel in this)
+			BaseStatusPanel[] panels = new BaseStatusPanel[Count];
+			CopyTo(panels, 0);
+			base.Clear();
+			foreach(BaseStatusPanel panel in panels)
 			{
 				panel.HideObjects(true);
 			}
-			base.Clear();
 		} 
 
 		public void Insert(int index, BaseStatusPanel value)
@@ -96,6 +98,10 @@ namespace BriviNix.ElementsEx
 			base.Insert(index,value);
 			value.Collection = this;
 			value.PanelChanged += new EventHandler((Owner as StatusBar).OnPanelChanged);
+			if(Owner != null)
+			{
+				(Owner as StatusBar).Invalidate();
+			}
 		} 
 
 		public bool Contains(BaseStatusPanel value)

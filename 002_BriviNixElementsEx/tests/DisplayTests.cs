@@ -30,6 +30,22 @@ namespace BriviNix.ElementsEx.Tests
 			}
 		}
 
+		[Fact]
+		public void DoneOMeterRangeChangesBringTheValueIntoRange()
+		{
+			using (DoneOMeter meter = new DoneOMeter { Maximum = 100, Value = 70, TextStyle = MeterTextStyle.Value })
+			using (Graphics g = meter.CreateGraphics())
+			{
+				meter.Maximum = 10;
+				Assert.Equal(10, meter.Value);
+				meter.GetControlImage(g);
+				Assert.Equal("10", meter.Text);
+				meter.Minimum = 150;
+				Assert.Equal(250, meter.Maximum);
+				Assert.Equal(150, meter.Value);
+			}
+		}
+
 		[Theory]
 		[InlineData("14 segment", "Normal")]
 		[InlineData("7 segment", "Normal")]

@@ -71,9 +71,10 @@ namespace BriviNix.ElementsEx.Tests
 					Assert.False(form.Region.IsVisible(1, 1, g));
 					Assert.True(form.Region.IsVisible(50, 30, g));
 				}
-				Region region = RegionGen.BitmapToRegion(Shape(), TransparentColorSource.LowerRightPixel, Color.Empty, false);
-				Assert.False(region.IsVisible(99, 59));
-				Assert.True(region.IsVisible(50, 30));
+				// the given colour, here the ellipse's, is cut out instead of a corner's
+				Region region = RegionGen.BitmapToRegion(Shape(), TransparentColorSource.Custom, Color.Teal, false);
+				Assert.True(region.IsVisible(99, 59));
+				Assert.False(region.IsVisible(50, 30));
 			}
 		}
 
@@ -104,7 +105,7 @@ namespace BriviNix.ElementsEx.Tests
 			Assert.True(Brightness(tint(DrawStyle.LightGray)) > Brightness(tint(DrawStyle.Gray)));
 			Assert.True(Brightness(tint(DrawStyle.LightLightGray)) > Brightness(tint(DrawStyle.LightGray)));
 			Assert.True(Brightness(tint(DrawStyle.DarkGray)) < Brightness(tint(DrawStyle.Gray)));
-			Assert.True(Brightness(tint(DrawStyle.DarkDarkGray)) <= Brightness(tint(DrawStyle.DarkGray)));
+			Assert.True(Brightness(tint(DrawStyle.DarkDarkGray)) < Brightness(tint(DrawStyle.DarkGray)));
 
 			SkinInfo skin = new SkinInfo();
 			Assert.Equal(tint(DrawStyle.Dark), ((Bitmap)skin.TintImage(source, DrawStyle.Dark)).GetPixel(2, 2));

@@ -37,5 +37,17 @@ namespace BriviNix.ElementsEx.Tests
 				}
 			}
 		}
+
+		[Fact]
+		public void ASegmentOfAnotherSizeKeepsItAndSizesTheLabel()
+		{
+			using (LedLabel led = new LedLabel { Columns = 4 })
+			{
+				led.Segment = new LedSegment(3, "7 segment");
+				Assert.Equal(3, led.Segment.Size);
+				Assert.Equal(4 * led.Segment.CharacterWidth + 4, led.Width);
+				Assert.Equal(led.Segment.CharacterHeight + 4, led.Height);
+			}
+		}
 	}
 }

@@ -169,19 +169,33 @@ namespace BriviNix.ElementsEx.Tests
 		}
 
 		[Fact]
-		public void NumberEditTakesThePopupCalculatorsValueAndSteps()
+		public void NumberEditsDropButtonShowsThePopupCalculatorAndTakesItsValue()
 		{
 			using (Form form = new Form())
 			{
-				NumberEdit edit = new NumberEdit();
+				NumberEdit edit = new NumberEdit { Location = new Point(100, 120) };
 				form.Controls.Add(edit);
 				form.Show();
 				Application.DoEvents();
 				Mouse(edit, "OnMouseDown", new Point(edit.Width - 8, edit.Height / 2));
 				Mouse(edit, "OnMouseUp", new Point(edit.Width - 8, edit.Height / 2));
 				Form popup = form.OwnedForms.Single();
+				Application.DoEvents();
 				Assert.True(popup.Visible);
 				Calculator calc = popup.Controls.OfType<Calculator>().Single();
+
+				// on screen below the edit, the calculator's window filling it and its display drawn
+				Rectangle calcOnScreen = calc.RectangleToScreen(calc.ClientRectangle);
+				Rectangle editOnScreen = edit.RectangleToScreen(edit.ClientRectangle);
+				Assert.InRange(popup.Top, editOnScreen.Bottom, editOnScreen.Bottom + 30);
+				Assert.InRange(popup.Left, editOnScreen.Left - 10, editOnScreen.Left + 10);
+				Assert.Equal(popup.Bounds, calcOnScreen);
+				using (Bitmap shot = new Bitmap(calcOnScreen.Width, calcOnScreen.Height))
+				{
+					using (Graphics g = Graphics.FromImage(shot))
+						g.CopyFromScreen(calcOnScreen.Location, Point.Empty, shot.Size);
+					Assert.Equal(calc.DisplayColor.ToArgb(), shot.GetPixel(8, 5).ToArgb());
+				}
 				Type(calc, "6*7=");
 				Assert.False(popup.Visible);
 				Assert.Equal(42, edit.Value);

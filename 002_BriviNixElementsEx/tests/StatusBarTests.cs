@@ -147,7 +147,7 @@ namespace BriviNix.ElementsEx.Tests
 		}
 
 		[Fact]
-		public void HostedControlsFollowTheirPanelsAndShowAgainAfterClearWithoutGrip()
+		public void HostedControlsFollowTheirPanelsAndLeaveTheShownBarWithThem()
 		{
 			using (Form form = new Form { Width = 500, FormBorderStyle = FormBorderStyle.FixedSingle })
 			{
@@ -162,26 +162,33 @@ namespace BriviNix.ElementsEx.Tests
 
 				ProgressBar progressBar = bar.Controls.OfType<ProgressBar>().Single();
 				DoneOMeter doneOMeter = bar.Controls.OfType<DoneOMeter>().Single();
+				Button hosted = bar.Controls.OfType<Button>().Single();
 				Assert.Equal(50, progressBar.Maximum);
 				Assert.Equal(20, progressBar.Value);
 				Assert.Equal(40, doneOMeter.Maximum);
 				Assert.Equal(10, doneOMeter.Value);
 
-				// hidden while the panels are cleared: on Mono, hiding a control of a shown bar
-				// repaints the bar at once, which would show it again before the panel leaves
-				form.Hide();
 				bar.Panels.Clear();
+				Application.DoEvents();
+				Assert.False(progressBar.Visible);
+				Assert.False(doneOMeter.Visible);
+				Assert.False(hosted.Visible);
+
 				bar.Panels.AddRange(new BaseStatusPanel[] { progress, meter, button });
-				form.Show();
 				Paint(bar);
 				Assert.True(progressBar.Visible);
 				Assert.True(doneOMeter.Visible);
-				Assert.True(bar.Controls.OfType<Button>().Single().Visible);
+				Assert.True(hosted.Visible);
+
+				bar.Panels.Remove(button);
+				Application.DoEvents();
+				Assert.False(hosted.Visible);
+				Assert.True(progressBar.Visible);
 			}
 		}
 
 		[Fact]
-		public void InsertedPanelBelongsToTheBarAndPaints()
+		public void InsertedPanelBelongsToTheShownBarAndPaints()
 		{
 			using (Form form = new Form())
 			{
@@ -190,7 +197,7 @@ namespace BriviNix.ElementsEx.Tests
 				StatusBar bar = ShownBar(form, new TextStatusPanel { Text = "first", Width = 60 });
 				bar.DrawPanel += e => drawn.Add(e.Panel);
 				bar.Panels.Insert(0, inserted);
-				Paint(bar);
+				Application.DoEvents();
 				Assert.Same(inserted, bar.Panels[0]);
 				Assert.Contains(inserted, drawn);
 			}
