@@ -186,7 +186,7 @@ namespace BriviNix.ElementsEx
                     // max. Example: min 0, Maximum set to -10 gives min -110.
                     if (value < _minValue)
                         _minValue = value - 100;
-                    _value = System.Math.Min(System.Math.Max(_value, _minValue), _maxValue); // if over range, will be reset to retain in range.
+                    Value = _value; // if over range, will be reset to retain in range.
                     this.Invalidate();
                 }
             }
@@ -207,7 +207,7 @@ namespace BriviNix.ElementsEx
                     // Minimum set to 150 gives max 250.
                     if (value > _maxValue)
                         _maxValue = value + 100;
-                    _value = System.Math.Min(System.Math.Max(_value, _minValue), _maxValue); // if over range, will be reset to retain in range.
+                    Value = _value; // if over range, will be reset to retain in range.
                     this.Invalidate();
                 }
             }
@@ -222,17 +222,16 @@ namespace BriviNix.ElementsEx
             set
             {
                 // Input outside [Minimum, Maximum] is stored as the nearer bound. A value equal to
-                // the stored one skips the repaint.
+                // the stored one, once in range, skips the repaint.
+                // retain in range
+                if (value > _maxValue)
+                    value = _maxValue;
+                else if (value < _minValue)
+                    value = _minValue;
+
                 if (_value != value)
                 {
-                    // retain in range
-                    if (value > _maxValue)
-                        _value = _maxValue;
-                    else if (value < _minValue)
-                        _value = _minValue;
-                    else
-                        _value = value;
-
+                    _value = value;
                     this.Invalidate();
                 }
             }

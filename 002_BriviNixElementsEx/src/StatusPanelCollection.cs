@@ -68,10 +68,7 @@ namespace BriviNix.ElementsEx
 
 		public void Remove(BaseStatusPanel value)
 		{
-			base.Remove(value);
-			value.HideObjects(true);
-			value.PanelChanged -= new EventHandler((Owner as StatusBar).OnPanelChanged);
-			value.Dispose();
+			Remove((object)value);
 		} 
 
 		public override void Remove(object value)

@@ -18,6 +18,7 @@ Public Class NavATests
     Private ReadOnly Tree As cNavigator
     Private ReadOnly List As cFileList
     Private ReadOnly Info As TextBox
+    Private ReadOnly FullListing As String() = {"Up Dir..", "alpha", "beta", "data.csv", "notes.txt"}
 
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(Folder, "alpha"))
@@ -48,12 +49,16 @@ Public Class NavATests
         Return List.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = name)
     End Function
 
+    Private Sub Click(ByVal name As String)
+        Item(name).Focused = True
+        Item(name).Selected = True
+    End Sub
+
     ''' <summary>
     ''' As a user's double-click: its first click selects the item, then DoubleClick is raised.
     ''' </summary>
     Private Sub DoubleClick(ByVal name As String)
-        Item(name).Focused = True
-        Item(name).Selected = True
+        Click(name)
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(List, {EventArgs.Empty})
     End Sub
 
@@ -70,7 +75,7 @@ Public Class NavATests
 
         Nav.p_UNC_PATH = WindowsFolder
         Assert.Equal(Path.GetFileName(Folder), Tree.SelectedNode.Text)
-        Assert.Equal({"Up Dir..", "alpha", "beta", "data.csv", "notes.txt"}, Names())
+        Assert.Equal(FullListing, Names())
         Assert.Equal("File Folder", Item("alpha").SubItems(1).Text)
         Assert.Equal("TXT File", Item("notes.txt").SubItems(1).Text)
         Assert.Equal("Folders... 2   Files... 2", Info.Text)
@@ -97,7 +102,7 @@ Public Class NavATests
 
         DoubleClick("Up Dir..")
         Assert.Equal(WindowsFolder, Nav.p_UNC_PATH)
-        Assert.Equal({"Up Dir..", "alpha", "beta", "data.csv", "notes.txt"}, Names())
+        Assert.Equal(FullListing, Names())
     End Sub
 
     <Fact>
@@ -106,15 +111,13 @@ Public Class NavATests
         AddHandler Nav.FileSelectionChanged, Sub(p) changed = p
         Nav.p_UNC_PATH = WindowsFolder
 
-        Item("notes.txt").Focused = True
-        Item("notes.txt").Selected = True
+        Click("notes.txt")
         Assert.Equal(WindowsFolder & "notes.txt", changed)
         Assert.Equal("notes.txt", Nav.FileName)
 
-        Item("beta").Focused = True
-        Item("beta").Selected = True
+        Click("beta")
         Assert.Equal(WindowsFolder, Nav.p_UNC_PATH)
-        Assert.Equal({"Up Dir..", "alpha", "beta", "data.csv", "notes.txt"}, Names())
+        Assert.Equal(FullListing, Names())
         Assert.Equal(WindowsFolder & "notes.txt", changed)
     End Sub
 
@@ -124,7 +127,7 @@ Public Class NavATests
         For Each command As String In {"LARGE_ICONS", "SMALL_ICONS"}
             Assert.Equal("", Nav.p_SET_FILELIST_ICONS(command))
             Assert.Equal("", Nav.p_SET_TREEVIEW_ICONS(command))
-            Assert.Equal({"Up Dir..", "alpha", "beta", "data.csv", "notes.txt"}, Names())
+            Assert.Equal(FullListing, Names())
         Next
     End Sub
 End Class
