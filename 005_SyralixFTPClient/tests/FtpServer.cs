@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Net;
@@ -16,6 +17,7 @@ namespace Syralix.FTPClient.Tests
 		private readonly Process process;
 		public readonly string Root;
 		public readonly int Port;
+		public readonly List<string> Log = new List<string>();
 		
 		public FtpServer(int port = 0)
 		{
@@ -32,6 +34,7 @@ namespace Syralix.FTPClient.Tests
 			process = Process.Start(new ProcessStartInfo("/usr/bin/python3",
 				"-m pyftpdlib -i 127.0.0.1 -p " + port + " -w -d " + Root + " -u " + User + " -P " + Password)
 				{ UseShellExecute = false, RedirectStandardError = true, RedirectStandardOutput = true });
+			process.ErrorDataReceived += (sender, e) => { if (e.Data != null) lock (Log) Log.Add(e.Data); };
 			process.BeginErrorReadLine();
 			process.BeginOutputReadLine();
 			for (int i = 0; i < 100; i++)

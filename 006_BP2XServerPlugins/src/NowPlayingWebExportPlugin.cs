@@ -114,6 +114,7 @@ namespace BP2X.ServerPlugins
                 nvc.Add("Working Set", Environment.WorkingSet.ToString());
                 _logger.Error(ex.Message, ex);
                 MessageBox.Show(null, ex.Message, "Exception", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                return;
             }
 
             TimerCallback t1 = new TimerCallback(_timer_ontick);
@@ -125,6 +126,7 @@ namespace BP2X.ServerPlugins
         /// </summary>
         public void Dispose()
         {
+            if (_timer == null) return; // Start did not connect to the players
             _timer.Dispose();
             // disconnect to events
             DetachEvents();
@@ -334,7 +336,7 @@ namespace BP2X.ServerPlugins
                             f.FTPOpen(_ftpserver, 21);
                             f.FTPConnect(_ftpusername, _ftppassword);
                             f.FTPSetCurrentDirectory(_ftpdirectory);
-                            f.FTPPutFile(toPath, _outputfilename, Syralix.FTPClient.FileTransferType.ASCII);
+                            f.FTPPutFile(toPath, _outputfilename, Syralix.FTPClient.FileTransferType.Binary);
                             f.FTPClose();
                         }
                         catch (Exception ex)
@@ -352,6 +354,7 @@ namespace BP2X.ServerPlugins
 
         private Player.PlayerEventType _EventType;
         private Player.PlayerData _Data;
+        private readonly object _publishLock = new object();
 
         /// <summary>
         /// Overriden method
@@ -362,10 +365,16 @@ namespace BP2X.ServerPlugins
         public object ReceivePlayerMessage(Player.PlayerEventType EventType, Player.PlayerData Data)
         {
             _logger.Debug("About to create a new thread in ReceivePlayerMessage for NowPlayingWebExportPlugin");
-            _EventType = EventType;
-            _Data = Data;
-
-            ThreadStart ts = new ThreadStart(ReceivePlayerMessage);
+            // each thread publishes its own event, one at a time
+            ThreadStart ts = delegate
+            {
+                lock (_publishLock)
+                {
+                    _EventType = EventType;
+                    _Data = Data;
+                    ReceivePlayerMessage();
+                }
+            };
             Thread t = new Thread(ts);
 
             t.Start();

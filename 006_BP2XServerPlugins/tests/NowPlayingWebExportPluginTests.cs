@@ -79,6 +79,26 @@ namespace BP2X.ServerPlugins.Tests
             Assert.Contains("Performer: {%Performer%}", page);
         }
 
+        [Fact]
+        public void TracksStartedTogetherOnBothPlayersAreEachPublished()
+        {
+            NowPlayingWebExportPlugin plugin = Load();
+            plugin.Start();
+            FirstPlayer.Player.Play(new Player.PlayerData { MediaId = 1 });
+            SecondPlayer.Player.Play(new Player.PlayerData { MediaId = 3 });
+            String[] stored = new String[0];
+            for (int i = 0; i < 100 && stored.Length < 2; i++)
+            {
+                Thread.Sleep(100);
+                lock (_server.Log)
+                    stored = _server.Log.FindAll(l => l.Contains("STOR") && l.Contains("completed=1")).ConvertAll(l => l.Substring(l.IndexOf("bytes="))).ToArray();
+            }
+            plugin.Dispose();
+            // the two pages differ in length, so each track's own page was stored
+            Assert.Equal(2, stored.Length);
+            Assert.NotEqual(stored[0].Split(' ')[0], stored[1].Split(' ')[0]);
+        }
+
         private String Configure(String directory)
         {
             String tags = null;
