@@ -52,6 +52,7 @@ Imports System.Drawing.Printing
             For Each ctrl In Me.ctrlProvidedProperties.Keys
                 ' Remove the subscription to this particular control	
                 RemoveHandler ctrl.Validating, AddressOf Me.ValidatingHandler
+                RemoveHandler ctrl.MouseUp, AddressOf Me.MouseUpHandler
             Next ctrl
             If Not (components Is Nothing) Then
                 components.Dispose()
@@ -80,10 +81,7 @@ Imports System.Drawing.Printing
     ' /// <remarks>The custom validation binder will not extend controls that are not useful to validate.</remarks>
     Public Function CanExtend(ByVal extendee As Object) As Boolean Implements System.ComponentModel.IExtenderProvider.CanExtend
         ' The listed types get no provided properties; every other extendee is accepted.
-        If (TypeOf extendee Is TextBox) _
-            Or (TypeOf extendee Is ListControl) _
-            Or (TypeOf extendee Is CheckBox) _
-            Or (TypeOf extendee Is Button) _
+        If (TypeOf extendee Is Button) _
             Or (TypeOf extendee Is Panel) _
             Or (TypeOf extendee Is PictureBox) _
             Or (TypeOf extendee Is LinkLabel) _
@@ -201,8 +199,9 @@ Imports System.Drawing.Printing
     ' /// <param name="sender">The object firing the event (a control in the form to be validated).</param>
     ' /// <param name="e">Event parameters. NOT USED.</param>
     Private Sub MouseUpHandler(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        ' Unlike ValidatingHandler, this runs without checking Enabled or FormIsClosing, so a
-        ' mouse click refreshes the error display even while focus stays on the control.
+        ' A mouse click refreshes the error display even while focus stays on the control.
+        If Not Enabled Then Exit Sub
+        If FormIsClosing() Then Exit Sub
         Dim ctrl As Control = CType(sender, Control)
         ProcessError(ctrl)
     End Sub

@@ -285,17 +285,21 @@ Public Class FieldManager
         m_bSuspendDirtyChecking = True
         Dim i As Integer
         Dim fb As FieldBase
-        For i = 0 To colFields.Count - 1
-            fb = CType(colFields.GetByIndex(i), FieldBase)
+        Try
+            For i = 0 To colFields.Count - 1
+                fb = CType(colFields.GetByIndex(i), FieldBase)
 
-            If fb.Direction <> FieldManagerProvider.enuDirection.directionToDataRowOnly Then
-                fb.FillControl(CurrentRow)
-            End If
-        Next i
-        ' Handlers run while checking is still suspended, so controls they set do not raise
-        ' DirtyChanged. A single check follows once everything is filled.
-        RaiseEvent FillControlsInvoked()
-        m_bSuspendDirtyChecking = False
+                ' With no current row (an empty table) the controls are left as they are.
+                If CurrentRow IsNot Nothing AndAlso fb.Direction <> FieldManagerProvider.enuDirection.directionToDataRowOnly Then
+                    fb.FillControl(CurrentRow)
+                End If
+            Next i
+            ' Handlers run while checking is still suspended, so controls they set do not raise
+            ' DirtyChanged. A single check follows once everything is filled.
+            RaiseEvent FillControlsInvoked()
+        Finally
+            m_bSuspendDirtyChecking = False
+        End Try
         Me.CheckForDirtyChange(Me)
     End Sub
 
@@ -310,7 +314,7 @@ Public Class FieldManager
         For i = 0 To colFields.Count - 1
             fb = CType(colFields.GetByIndex(i), FieldBase)
 
-            If fb.Direction <> FieldManagerProvider.enuDirection.directionToControlsOnly Then
+            If CurrentRow IsNot Nothing AndAlso fb.Direction <> FieldManagerProvider.enuDirection.directionToControlsOnly Then
                 fb.FillDataRowField(CurrentRow)
             End If
         Next i

@@ -49,6 +49,12 @@ Public Class RequiredValidator
             Dim ctrl As Control
             For Each ctrl In ctrlProvidedProperties.Keys
                 RemoveHandler ctrl.Validating, AddressOf ValidatingHandler
+                RemoveHandler ctrl.KeyUp, AddressOf CheckOnKeystrokeHandler
+                RemoveHandler ctrl.MouseUp, AddressOf MouseUpHandler
+                If TypeOf ctrl Is ComboBox Then
+                    RemoveHandler CType(ctrl, ComboBox).DropDown, AddressOf DropDownHandler
+                    RemoveHandler CType(ctrl, ComboBox).SelectedIndexChanged, AddressOf IndexChangedHandler
+                End If
             Next
             If Not (components Is Nothing) Then
                 components.Dispose()
@@ -296,9 +302,9 @@ Public Class RequiredValidator
                 ctrl.BackColor = InvalidBackColor
             End If
             If TooltipProvider IsNot Nothing Then
-                ' A tooltip starting with "**" is taken to be an error message, not the control's
-                ' own tooltip, so it isn't saved.
-                If Left(TooltipProvider.GetToolTip(ctrl), 2) <> "**" Then
+                ' A tooltip starting with "**", or the error being shown again, is an error message,
+                ' not the control's own tooltip, so it isn't saved.
+                If Left(TooltipProvider.GetToolTip(ctrl), 2) <> "**" AndAlso TooltipProvider.GetToolTip(ctrl) <> sError Then
                     vp.ExistingToolTip = TooltipProvider.GetToolTip(ctrl)
                 End If
                 TooltipProvider.SetToolTip(ctrl, sError)

@@ -44,6 +44,9 @@ Public Class TextboxValidator
             Dim ctrl As Control
             For Each ctrl In ctrlProvidedProperties.Keys
                 RemoveHandler ctrl.Validating, AddressOf ValidatingHandler
+                RemoveHandler ctrl.KeyUp, AddressOf CheckOnKeystrokeHandler
+                RemoveHandler ctrl.KeyPress, AddressOf DecimalKeyPressHandler
+                RemoveHandler ctrl.KeyPress, AddressOf IntegerKeyPressHandler
             Next
             If Not (components Is Nothing) Then
                 components.Dispose()
@@ -249,7 +252,9 @@ Public Class TextboxValidator
     Public Sub SetDataType(ByVal ctrl As Control, ByVal value As DataTypeConstants)
         GetAddControl(ctrl).DataType = value
 
-        'Add mask input for control:
+        'Add mask input for control, in place of the one for an earlier type:
+        RemoveHandler ctrl.KeyPress, AddressOf Me.DecimalKeyPressHandler
+        RemoveHandler ctrl.KeyPress, AddressOf Me.IntegerKeyPressHandler
         Select Case value
             Case DataTypeConstants.SingleType, DataTypeConstants.DoubleType, DataTypeConstants.DecimalType
                 AddHandler ctrl.KeyPress, AddressOf Me.DecimalKeyPressHandler
@@ -452,10 +457,10 @@ Reject:
                 ctrl.BackColor = InvalidBackColor
             End If
             If TooltipProvider IsNot Nothing Then
-                ' A tooltip starting with "**" is treated as an error message, not the control's
-                ' own tooltip. The conversion error built in GetErrorMessage starts with "**", so
-                ' it is never saved as the original.
-                If Left(TooltipProvider.GetToolTip(ctrl), 2) <> "**" Then vp.ExistingToolTip = TooltipProvider.GetToolTip(ctrl)
+                ' A tooltip starting with "**", or the error being shown again, is treated as an error
+                ' message, not the control's own tooltip. The conversion error built in
+                ' GetErrorMessage starts with "**", so it is never saved as the original.
+                If Left(TooltipProvider.GetToolTip(ctrl), 2) <> "**" AndAlso TooltipProvider.GetToolTip(ctrl) <> sError Then vp.ExistingToolTip = TooltipProvider.GetToolTip(ctrl)
                 TooltipProvider.SetToolTip(ctrl, sError)
             End If
         Else

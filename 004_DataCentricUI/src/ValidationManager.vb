@@ -121,10 +121,9 @@ Public Class ValidationManager
     <Browsable(False)> _
     Public ReadOnly Property InvalidControls() As ArrayList
         Get
-            ' Keyed by TabIndex so the result comes out in tab order. SortedList.Add throws
-            ' ArgumentException on a duplicate key. Two invalid controls with the same TabIndex
-            ' make this property throw, for example controls in different containers or one
-            ' control reported by two validators.
+            ' Keyed by TabIndex and then the order found, so the result comes out in tab order and
+            ' two invalid controls with the same TabIndex (controls in different containers, or
+            ' one control reported by two validators) are both kept.
             Dim slInvalid As New SortedList(InvalidCount)
             Dim c As Control, o As Object
             Dim i As Integer
@@ -134,19 +133,19 @@ Public Class ValidationManager
                 ' roughly the square of the control count.
                 For i = 0 To Me.TextboxValidator.InvalidCount - 1
                     c = Me.TextboxValidator(i)
-                    slInvalid.Add(c.TabIndex, c)
+                    slInvalid.Add(Tuple.Create(c.TabIndex, slInvalid.Count), c)
                 Next
             End If
             If Not Me.RequiredValidator Is Nothing Then
                 For i = 0 To Me.RequiredValidator.InvalidCount - 1
                     c = Me.RequiredValidator(i)
-                    slInvalid.Add(c.TabIndex, c)
+                    slInvalid.Add(Tuple.Create(c.TabIndex, slInvalid.Count), c)
                 Next
             End If
             If Not Me.CustomValidator Is Nothing Then
                 For i = 0 To Me.CustomValidator.InvalidCount - 1
                     c = Me.CustomValidator(i)
-                    slInvalid.Add(c.TabIndex, c)
+                    slInvalid.Add(Tuple.Create(c.TabIndex, slInvalid.Count), c)
                 Next
             End If
 
@@ -176,21 +175,21 @@ Public Class ValidationManager
                 For iIndex = 0 To Me.TextboxValidator.InvalidCount - 1
                     c = Me.TextboxValidator(iIndex)
                     s = Me.TextboxValidator.GetErrorMessage(c)
-                    slInvalid.Add(c.TabIndex, s)
+                    slInvalid.Add(Tuple.Create(c.TabIndex, slInvalid.Count), s)
                 Next
             End If
             If Not Me.RequiredValidator Is Nothing Then
                 For iIndex = 0 To Me.RequiredValidator.InvalidCount - 1
                     c = Me.RequiredValidator(iIndex)
                     s = Me.RequiredValidator.GetErrorMessage(c)
-                    slInvalid.Add(c.TabIndex, s)
+                    slInvalid.Add(Tuple.Create(c.TabIndex, slInvalid.Count), s)
                 Next
             End If
             If Not Me.CustomValidator Is Nothing Then
                 For iIndex = 0 To Me.CustomValidator.InvalidCount - 1
                     c = Me.CustomValidator(iIndex)
                     s = Me.CustomValidator.GetErrorMessage(c)
-                    slInvalid.Add(c.TabIndex, s)
+                    slInvalid.Add(Tuple.Create(c.TabIndex, slInvalid.Count), s)
                 Next
             End If
 

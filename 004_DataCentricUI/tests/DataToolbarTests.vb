@@ -101,4 +101,22 @@ Public Class DataToolbarTests
             Assert.Equal("Newcomer", f.txtName.Text)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AnEmptyTableShowsNoRecordAndDirtyCheckingGoesOn()
+        Using f As New BoundForm(False)
+            f.Fields.DataTable = f.Table
+            f.Fields.FillControls()
+            Assert.Equal("0 of 0", f.RecordLabel)
+            f.Fields.FillDataRow()
+
+            Dim states As New List(Of Boolean)
+            AddHandler f.Fields.DirtyChanged, Sub(s, e) states.Add(e.Dirty)
+            f.Table.Rows.Add("Ada", 36, True, "A", New Date(1815, 12, 10))
+            f.Click("btnLastRecord")
+            Assert.Equal("1 of 1", f.RecordLabel)
+            f.txtName.Text = "Augusta"
+            Assert.Equal({True}, states.ToArray())
+        End Using
+    End Sub
 End Class

@@ -41,4 +41,61 @@ Public Class ValidationTests
             Assert.True(f.Button("btnSave").Enabled)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub InvalidControlsSharingATabIndexAreAllListed()
+        Using f As New BoundForm(True)
+            f.TextValidator.SetRequired(f.txtName, True)
+            f.TextValidator.SetDisplayName(f.txtName, "Name")
+            f.Required.SetRequired(f.chkActive, True)
+            f.Required.SetDisplayName(f.chkActive, "Active")
+            ' as controls in separate containers may
+            f.chkActive.TabIndex = f.txtName.TabIndex
+            f.txtName.Text = ""
+            f.chkActive.CheckState = CheckState.Indeterminate
+
+            Assert.Equal({f.txtName, f.chkActive}, f.Validation.InvalidControls.ToArray())
+            Assert.Equal({"Name is required", "Active must be checked or unchecked"}, f.Validation.InvalidMessages.ToArray())
+            Assert.Equal("Active must be checked or unchecked", f.Validation(1))
+            Assert.Equal(" - Name is required" & vbCrLf & " - Active must be checked or unchecked", f.Validation.ValidationSummary)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FixedControlGetsItsOwnTooltipBackAfterRepeatedFailures()
+        Using f As New BoundForm(True)
+            Dim tips As New ToolTip
+            f.Required.TooltipProvider = tips
+            f.TextValidator.TooltipProvider = tips
+            f.Required.SetRequired(f.chkActive, True)
+            f.TextValidator.SetRequired(f.txtName, True)
+            tips.SetToolTip(f.chkActive, "Tick when active")
+            tips.SetToolTip(f.txtName, "Full name")
+
+            f.chkActive.CheckState = CheckState.Indeterminate
+            f.txtName.Text = ""
+            For i As Integer = 1 To 2
+                f.Required.ProcessError(f.chkActive)
+                f.TextValidator.ProcessError(f.txtName)
+            Next
+            Assert.Equal("chkActive must be checked or unchecked", tips.GetToolTip(f.chkActive))
+
+            f.chkActive.CheckState = CheckState.Checked
+            f.txtName.Text = "Ada"
+            f.Required.ProcessError(f.chkActive)
+            f.TextValidator.ProcessError(f.txtName)
+            Assert.Equal("Tick when active", tips.GetToolTip(f.chkActive))
+            Assert.Equal("Full name", tips.GetToolTip(f.txtName))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CustomValidationBinderExtendsTheInputControls()
+        Using binder As New CustomValidationBinder, f As New BoundForm(False)
+            Assert.True(binder.CanExtend(f.txtName))
+            Assert.True(binder.CanExtend(f.chkActive))
+            Assert.True(binder.CanExtend(New ComboBox))
+            Assert.False(binder.CanExtend(f.Button("btnSave")))
+        End Using
+    End Sub
 End Class
