@@ -35,6 +35,10 @@ Partial Public Class NavA
 	''' tick.
 	''' </summary>
 	Private m_FILE_SYSTEM_COUNTER(1) As Integer
+	''' <summary>
+	''' Taken by the watcher threads that fill the queues and by Timer1_Tick that reads and resets them.
+	''' </summary>
+	Private m_FSW_LOCK As New Object
 
 	'enhancements
 	Private m_LaunchFileOnDoubleClick As Boolean = False
@@ -55,7 +59,6 @@ Partial Public Class NavA
 		Dim SFI As New SHFILEINFO
 		Dim uFlags As SHGFI = SHGFI.SYSICONINDEX
 		Dim intDrives As String = GetLogicalDrives()
-		Dim intMyItem As String
 		Dim strTitle As String
 		Dim nodeRootFolder, nodeRootNodes, nodeSubs As TreeNode
 		Dim intIdx, lpFlg, lFlags, intLen As Integer
@@ -131,8 +134,7 @@ Partial Public Class NavA
 				End If
 
 				'display root folder icon
-				intMyItem = Marshal.PtrToStringAuto(lpPIDL)
-				lTemp = SHGetFileInfo(intMyItem, 0, SFI, Marshal.SizeOf(SFI), CInt(uFlags Or SHGFI.PIDL))
+				lTemp = SHGetFileInfo(lpPIDL, 0, SFI, Marshal.SizeOf(SFI), CInt(uFlags Or SHGFI.PIDL))
 
 			Finally
 				'release root folder memory handle
@@ -155,8 +157,7 @@ Partial Public Class NavA
 				End If
 
 				'display root folder icon
-				intMyItem = Marshal.PtrToStringAuto(lpPIDL)
-				lTemp = SHGetFileInfo(intMyItem, 0, SFI, Marshal.SizeOf(SFI), CInt(uFlags Or SHGFI.PIDL))
+				lTemp = SHGetFileInfo(lpPIDL, 0, SFI, Marshal.SizeOf(SFI), CInt(uFlags Or SHGFI.PIDL))
 
 			Finally
 				'release root folder memory handle
@@ -178,8 +179,7 @@ Partial Public Class NavA
 				End If
 
 				'display root folder icon
-				intMyItem = Marshal.PtrToStringAuto(lpPIDL)
-				lTemp = SHGetFileInfo(intMyItem, 0, SFI, Marshal.SizeOf(SFI), CInt(uFlags Or SHGFI.PIDL))
+				lTemp = SHGetFileInfo(lpPIDL, 0, SFI, Marshal.SizeOf(SFI), CInt(uFlags Or SHGFI.PIDL))
 
 			Finally
 				'release root folder memory window handle
@@ -206,8 +206,7 @@ Partial Public Class NavA
 				End If
 
 				'display root folder icon
-				intMyItem = Marshal.PtrToStringAuto(lpPIDL)
-				lTemp = SHGetFileInfo(intMyItem, 0, SFI, Marshal.SizeOf(SFI), CInt(uFlags Or SHGFI.PIDL))
+				lTemp = SHGetFileInfo(lpPIDL, 0, SFI, Marshal.SizeOf(SFI), CInt(uFlags Or SHGFI.PIDL))
 
 				For Each Computer In Computers
 					nodeSubs = nodeRootNodes.Nodes.Add(Computer)
@@ -432,7 +431,8 @@ Partial Public Class NavA
 
 	Private Sub cNavigator_AfterCollapse(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles cNavigator.AfterCollapse
 		Dim UNCPath As String = GetUNCExplorerPath(e.Node.FullPath)
-		If System.IO.Directory.Exists(UNCPath) Then
+		' Only the selected folder is the one the list shows; another node's collapse leaves the path.
+		If e.Node Is Me.cNavigator.SelectedNode AndAlso System.IO.Directory.Exists(UNCPath) Then
 			Me.Cursor = Cursors.WaitCursor
 			EXPLORER_PATH = UNCPath
 			Me.Cursor = Cursors.Default
@@ -642,27 +642,33 @@ Partial Public Class NavA
 
 	Private Sub OnDirCreated(ByVal obSource As Object, ByVal SIF As System.IO.FileSystemEventArgs)
 		' Empty paths are not queued, because an empty slot (0) means the queue holds nothing.
-		If SIF.FullPath > Trim("") Then
-			ReDim Preserve m_D_FSW_CREATE(UBound(m_D_FSW_CREATE) + 1)
-			m_D_FSW_CREATE(UBound(m_D_FSW_CREATE) - 1) = SIF.FullPath
-		End If
+		SyncLock m_FSW_LOCK
+			If SIF.FullPath > Trim("") Then
+				ReDim Preserve m_D_FSW_CREATE(UBound(m_D_FSW_CREATE) + 1)
+				m_D_FSW_CREATE(UBound(m_D_FSW_CREATE) - 1) = SIF.FullPath
+			End If
+		End SyncLock
 	End Sub
 
 	Private Sub OnDirDeleted(ByVal obSource As Object, ByVal SIF As System.IO.FileSystemEventArgs)
-		If SIF.FullPath > Trim("") Then
-			ReDim Preserve m_D_FSW_DELETE(UBound(m_D_FSW_DELETE) + 1)
-			m_D_FSW_DELETE(UBound(m_D_FSW_DELETE) - 1) = SIF.FullPath
-		End If
+		SyncLock m_FSW_LOCK
+			If SIF.FullPath > Trim("") Then
+				ReDim Preserve m_D_FSW_DELETE(UBound(m_D_FSW_DELETE) + 1)
+				m_D_FSW_DELETE(UBound(m_D_FSW_DELETE) - 1) = SIF.FullPath
+			End If
+		End SyncLock
 
 	End Sub
 
 	Private Sub OnDirRenamed(ByVal obSource As Object, ByVal SIF As System.IO.RenamedEventArgs)
-		If SIF.FullPath > Trim("") Then
-			ReDim Preserve m_D_FSW_RENAME(UBound(m_D_FSW_RENAME) + 1)
-			' A rename entry holds the old path, "¬" and the new path in one string. Readers pass
-			' it to GetUNCRenameBefAftPaths.
-			m_D_FSW_RENAME(UBound(m_D_FSW_RENAME) - 1) = SIF.OldFullPath & "¬" & SIF.FullPath
-		End If
+		SyncLock m_FSW_LOCK
+			If SIF.FullPath > Trim("") Then
+				ReDim Preserve m_D_FSW_RENAME(UBound(m_D_FSW_RENAME) + 1)
+				' A rename entry holds the old path, "¬" and the new path in one string. Readers pass
+				' it to GetUNCRenameBefAftPaths.
+				m_D_FSW_RENAME(UBound(m_D_FSW_RENAME) - 1) = SIF.OldFullPath & "¬" & SIF.FullPath
+			End If
+		End SyncLock
 	End Sub
 
 	Private Function FileSystemWatcher(ByVal stPath As String) As Boolean
@@ -696,35 +702,41 @@ Partial Public Class NavA
 
 	Private Sub OnFileCreated(ByVal obSource As Object, ByVal SIF As System.IO.FileSystemEventArgs)
 
-		If SIF.FullPath > Trim("") Then
-			ReDim Preserve m_F_FSW_CREATE(UBound(m_F_FSW_CREATE) + 1)
-			m_F_FSW_CREATE(UBound(m_F_FSW_CREATE) - 1) = SIF.FullPath
-
-			' Only creates and deletes are counted. Renames reload on the next tick without
-			' waiting for a quiet interval.
-			m_FILE_SYSTEM_COUNTER(0) = m_FILE_SYSTEM_COUNTER(0) + 1
-		End If
+		SyncLock m_FSW_LOCK
+			If SIF.FullPath > Trim("") Then
+				ReDim Preserve m_F_FSW_CREATE(UBound(m_F_FSW_CREATE) + 1)
+				m_F_FSW_CREATE(UBound(m_F_FSW_CREATE) - 1) = SIF.FullPath
+	
+				' Only creates and deletes are counted. Renames reload on the next tick without
+				' waiting for a quiet interval.
+				m_FILE_SYSTEM_COUNTER(0) = m_FILE_SYSTEM_COUNTER(0) + 1
+			End If
+		End SyncLock
 
 	End Sub
 
 	Private Sub OnFileDeleted(ByVal obSource As Object, ByVal SIF As System.IO.FileSystemEventArgs)
 
-		If SIF.FullPath > Trim("") Then
-			ReDim Preserve m_F_FSW_DELETE(UBound(m_F_FSW_DELETE) + 1)
-			m_F_FSW_DELETE(UBound(m_F_FSW_DELETE) - 1) = SIF.FullPath
-
-			m_FILE_SYSTEM_COUNTER(0) = m_FILE_SYSTEM_COUNTER(0) + 1
-		End If
+		SyncLock m_FSW_LOCK
+			If SIF.FullPath > Trim("") Then
+				ReDim Preserve m_F_FSW_DELETE(UBound(m_F_FSW_DELETE) + 1)
+				m_F_FSW_DELETE(UBound(m_F_FSW_DELETE) - 1) = SIF.FullPath
+	
+				m_FILE_SYSTEM_COUNTER(0) = m_FILE_SYSTEM_COUNTER(0) + 1
+			End If
+		End SyncLock
 
 	End Sub
 
 	Private Sub OnFileRenamed(ByVal obSource As Object, ByVal SIF As System.IO.RenamedEventArgs)
 
-		If SIF.FullPath > Trim("") Then
-			ReDim Preserve m_F_FSW_RENAME(UBound(m_F_FSW_RENAME) + 1)
-			m_F_FSW_RENAME(UBound(m_F_FSW_RENAME) - 1) = SIF.OldFullPath & "¬" & SIF.FullPath
-
-		End If
+		SyncLock m_FSW_LOCK
+			If SIF.FullPath > Trim("") Then
+				ReDim Preserve m_F_FSW_RENAME(UBound(m_F_FSW_RENAME) + 1)
+				m_F_FSW_RENAME(UBound(m_F_FSW_RENAME) - 1) = SIF.OldFullPath & "¬" & SIF.FullPath
+	
+			End If
+		End SyncLock
 
 	End Sub
 
@@ -835,9 +847,11 @@ Partial Public Class NavA
 								End If
 
 								If LCase(Mid(EXPLORER_PATH, 1, 3)) = LCase(Mid(m_CDROM_STATUS(intIdx), 1, 3)) Then
-									Me.cFileList.ListFiles(Mid(EXPLORER_PATH, 1, 3), Nothing)
+									' the shown subfolder went with the old media: the drive root is shown instead
+									EXPLORER_PATH = Mid(EXPLORER_PATH, 1, 3)
+									Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
 									cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
-									AddIcons(Mid(EXPLORER_PATH, 1, 3))
+									AddIcons(EXPLORER_PATH)
 								End If
 							End If
 						Next nodeSubs
@@ -852,151 +866,154 @@ Partial Public Class NavA
 			Application.DoEvents()
 		Next intIdx
 
-		If Trim(m_F_FSW_CREATE(0)) > "" Then
-			' Only the first queued path is tested. Its folder part, as StripUNCExtension returns
-			' it, must equal EXPLORER_PATH, ignoring case.
-			If LCase(EXPLORER_PATH) = LCase(StripUNCExtension(m_F_FSW_CREATE(0))) Then
-				' Create and delete events share counter (0), and counter (1) holds the value seen
-				' on the previous tick. The list is reloaded only on a tick that finds no new
-				' events since the last one, which means a quiet Timer1 interval of 2000 ms.
-				' Example: five creates arrive, so tick one copies 5 into (1) and waits; if
-				' nothing more arrives, tick two sees 5 is not below 5 and reloads.
-				If m_FILE_SYSTEM_COUNTER(1) < m_FILE_SYSTEM_COUNTER(0) Then
-					m_FILE_SYSTEM_COUNTER(1) = m_FILE_SYSTEM_COUNTER(0)
+		' The watcher threads queue under the same lock, so no entry is lost to a reset here.
+		SyncLock m_FSW_LOCK
+			If Trim(m_F_FSW_CREATE(0)) > "" Then
+				' Only the first queued path is tested. Its folder part, as StripUNCExtension returns
+				' it, must equal EXPLORER_PATH, ignoring case.
+				If LCase(EXPLORER_PATH) = LCase(StripUNCExtension(m_F_FSW_CREATE(0))) Then
+					' Create and delete events share counter (0), and counter (1) holds the value seen
+					' on the previous tick. The list is reloaded only on a tick that finds no new
+					' events since the last one, which means a quiet Timer1 interval of 2000 ms.
+					' Example: five creates arrive, so tick one copies 5 into (1) and waits; if
+					' nothing more arrives, tick two sees 5 is not below 5 and reloads.
+					If m_FILE_SYSTEM_COUNTER(1) < m_FILE_SYSTEM_COUNTER(0) Then
+						m_FILE_SYSTEM_COUNTER(1) = m_FILE_SYSTEM_COUNTER(0)
+					Else
+						Me.Cursor = Cursors.WaitCursor
+						Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
+						cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
+						ReDim m_F_FSW_CREATE(0)
+						ReDim m_FILE_SYSTEM_COUNTER(1)
+						AddIcons(EXPLORER_PATH)
+						Me.Cursor = Cursors.Default
+					End If
 				Else
-					Me.Cursor = Cursors.WaitCursor
-					Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
-					cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
+					' If the first queued file lies outside the shown folder, the whole queue and both
+					' counters are discarded, even if later entries lie inside it.
 					ReDim m_F_FSW_CREATE(0)
 					ReDim m_FILE_SYSTEM_COUNTER(1)
-					AddIcons(EXPLORER_PATH)
-					Me.Cursor = Cursors.Default
+
 				End If
-			Else
-				' If the first queued file lies outside the shown folder, the whole queue and both
-				' counters are discarded, even if later entries lie inside it.
-				ReDim m_F_FSW_CREATE(0)
-				ReDim m_FILE_SYSTEM_COUNTER(1)
-
 			End If
-		End If
 
-		If Trim(m_F_FSW_DELETE(0)) > "" Then
-			If LCase(EXPLORER_PATH) = LCase(StripUNCExtension(m_F_FSW_DELETE(0))) Then
-				If m_FILE_SYSTEM_COUNTER(1) < m_FILE_SYSTEM_COUNTER(0) Then
-					m_FILE_SYSTEM_COUNTER(1) = m_FILE_SYSTEM_COUNTER(0)
+			If Trim(m_F_FSW_DELETE(0)) > "" Then
+				If LCase(EXPLORER_PATH) = LCase(StripUNCExtension(m_F_FSW_DELETE(0))) Then
+					If m_FILE_SYSTEM_COUNTER(1) < m_FILE_SYSTEM_COUNTER(0) Then
+						m_FILE_SYSTEM_COUNTER(1) = m_FILE_SYSTEM_COUNTER(0)
+					Else
+						Me.Cursor = Cursors.WaitCursor
+						Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
+						cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
+						ReDim m_F_FSW_DELETE(0)
+						ReDim m_FILE_SYSTEM_COUNTER(1)
+						AddIcons(EXPLORER_PATH)
+						Me.Cursor = Cursors.Default
+					End If
 				Else
-					Me.Cursor = Cursors.WaitCursor
-					Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
-					cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
 					ReDim m_F_FSW_DELETE(0)
 					ReDim m_FILE_SYSTEM_COUNTER(1)
-					AddIcons(EXPLORER_PATH)
-					Me.Cursor = Cursors.Default
+
 				End If
-			Else
-				ReDim m_F_FSW_DELETE(0)
-				ReDim m_FILE_SYSTEM_COUNTER(1)
+			End If
+
+			If Trim(m_F_FSW_RENAME(0)) > "" Then
+				Dim lsPath(1) As String
+				lsPath(0) = GetUNCRenameBefAftPaths(m_F_FSW_RENAME(0), "FIRST_PART")
+				lsPath(1) = StripUNCExtension(lsPath(0))
+
+				If LCase(EXPLORER_PATH) = LCase(StripUNCExtension(lsPath(0))) Then
+					Me.Cursor = Cursors.WaitCursor
+					Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
+				End If
+
+				ReDim m_F_FSW_RENAME(0)
+				Me.Cursor = Cursors.Default
 
 			End If
-		End If
 
-		If Trim(m_F_FSW_RENAME(0)) > "" Then
-			Dim lsPath(1) As String
-			lsPath(0) = GetUNCRenameBefAftPaths(m_F_FSW_RENAME(0), "FIRST_PART")
-			lsPath(1) = StripUNCExtension(lsPath(0))
-
-			If LCase(EXPLORER_PATH) = LCase(StripUNCExtension(lsPath(0))) Then
+			If Trim(m_D_FSW_CREATE(0)) > "" Then
 				Me.Cursor = Cursors.WaitCursor
-				Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
+				With Me.cNavigator
+					.BeginUpdate()
+
+					For intIdx = LBound(m_D_FSW_CREATE) To UBound(m_D_FSW_CREATE) - 1
+						For Each nodeSubs In .Nodes
+							SearchTreeNodes("CREATE_FOLDER", nodeSubs, StripUNCExtension(m_D_FSW_CREATE(intIdx)), ftnGetUNCExtension(m_D_FSW_CREATE(intIdx)))
+							'only the first root node is searched; SearchTreeNodes walks beneath it
+							Exit For
+						Next nodeSubs
+					Next intIdx
+
+					.EndUpdate()
+				End With
+
+				'initialize ListView
+				If LCase(EXPLORER_PATH) = LCase(Mid(m_D_FSW_CREATE(0), 1, Len(EXPLORER_PATH))) Then
+					Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
+					cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
+					AddIcons(EXPLORER_PATH)
+				End If
+
+				ReDim m_D_FSW_CREATE(0)
+				Me.Cursor = Cursors.Default
+
 			End If
 
-			ReDim m_F_FSW_RENAME(0)
-			Me.Cursor = Cursors.Default
+			If Trim(m_D_FSW_RENAME(0)) > "" Then
 
-		End If
+				Me.Cursor = Cursors.WaitCursor
+				With Me.cNavigator
+					.BeginUpdate()
+					For intIdx = LBound(m_D_FSW_RENAME) To UBound(m_D_FSW_RENAME) - 1
+						For Each nodeSubs In .Nodes
+							SearchTreeNodes("RENAME_FOLDER", nodeSubs, GetUNCRenameBefAftPaths(m_D_FSW_RENAME(intIdx), "FIRST_PART"), ftnGetUNCExtension(m_D_FSW_RENAME(intIdx)))
+							'only the first root node is searched; SearchTreeNodes walks beneath it
+							Exit For
+						Next nodeSubs
+					Next intIdx
+					.EndUpdate()
+				End With
 
-		If Trim(m_D_FSW_CREATE(0)) > "" Then
-			Me.Cursor = Cursors.WaitCursor
-			With Me.cNavigator
-				.BeginUpdate()
+				'initialize ListView
+				If LCase(EXPLORER_PATH) = LCase(Mid(GetUNCRenameBefAftPaths(m_D_FSW_RENAME(0), "FIRST_PART"), 1, Len(EXPLORER_PATH))) Then
+					Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
+					cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
+					AddIcons(EXPLORER_PATH)
+				End If
 
-				For intIdx = LBound(m_D_FSW_CREATE) To UBound(m_D_FSW_CREATE) - 1
-					For Each nodeSubs In .Nodes
-						SearchTreeNodes("CREATE_FOLDER", nodeSubs, StripUNCExtension(m_D_FSW_CREATE(intIdx)), ftnGetUNCExtension(m_D_FSW_CREATE(intIdx)))
-						'only the first root node is searched; SearchTreeNodes walks beneath it
-						Exit For
-					Next nodeSubs
-				Next intIdx
+				ReDim m_D_FSW_RENAME(0)
+				Me.Cursor = Cursors.Default
 
-				.EndUpdate()
-			End With
-
-			'initialize ListView
-			If LCase(EXPLORER_PATH) = LCase(Mid(m_D_FSW_CREATE(0), 1, Len(EXPLORER_PATH))) Then
-				Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
-				cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
-				AddIcons(EXPLORER_PATH)
 			End If
 
-			ReDim m_D_FSW_CREATE(0)
-			Me.Cursor = Cursors.Default
+			If Trim(m_D_FSW_DELETE(0)) > "" Then
 
-		End If
+				Me.Cursor = Cursors.WaitCursor
+				With Me.cNavigator
+					.BeginUpdate()
+					For intIdx = LBound(m_D_FSW_DELETE) To UBound(m_D_FSW_DELETE) - 1
+						' Deleted folders are searched under every root node, unlike creates and
+						' renames.
+						For Each nodeSubs In .Nodes
+							SearchTreeNodes("DELETE_FOLDER", nodeSubs, m_D_FSW_DELETE(intIdx), Nothing)
+						Next nodeSubs
+					Next intIdx
+					.EndUpdate()
+				End With
 
-		If Trim(m_D_FSW_RENAME(0)) > "" Then
+				'initialize ListView
+				If LCase(EXPLORER_PATH) = LCase(Mid(m_D_FSW_DELETE(0), 1, Len(EXPLORER_PATH))) Then
+					Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
+					cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
+					AddIcons(EXPLORER_PATH)
+				End If
 
-			Me.Cursor = Cursors.WaitCursor
-			With Me.cNavigator
-				.BeginUpdate()
-				For intIdx = LBound(m_D_FSW_RENAME) To UBound(m_D_FSW_RENAME) - 1
-					For Each nodeSubs In .Nodes
-						SearchTreeNodes("RENAME_FOLDER", nodeSubs, GetUNCRenameBefAftPaths(m_D_FSW_RENAME(intIdx), "FIRST_PART"), ftnGetUNCExtension(m_D_FSW_RENAME(intIdx)))
-						'only the first root node is searched; SearchTreeNodes walks beneath it
-						Exit For
-					Next nodeSubs
-				Next intIdx
-				.EndUpdate()
-			End With
+				ReDim m_D_FSW_DELETE(0)
+				Me.Cursor = Cursors.Default
 
-			'initialize ListView
-			If LCase(EXPLORER_PATH) = LCase(Mid(GetUNCRenameBefAftPaths(m_D_FSW_RENAME(0), "FIRST_PART"), 1, Len(EXPLORER_PATH))) Then
-				Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
-				cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
-				AddIcons(EXPLORER_PATH)
 			End If
-
-			ReDim m_D_FSW_RENAME(0)
-			Me.Cursor = Cursors.Default
-
-		End If
-
-		If Trim(m_D_FSW_DELETE(0)) > "" Then
-
-			Me.Cursor = Cursors.WaitCursor
-			With Me.cNavigator
-				.BeginUpdate()
-				For intIdx = LBound(m_D_FSW_DELETE) To UBound(m_D_FSW_DELETE) - 1
-					' Deleted folders are searched under every root node, unlike creates and
-					' renames.
-					For Each nodeSubs In .Nodes
-						SearchTreeNodes("DELETE_FOLDER", nodeSubs, m_D_FSW_DELETE(intIdx), Nothing)
-					Next nodeSubs
-				Next intIdx
-				.EndUpdate()
-			End With
-
-			'initialize ListView
-			If LCase(EXPLORER_PATH) = LCase(Mid(m_D_FSW_DELETE(0), 1, Len(EXPLORER_PATH))) Then
-				Me.cFileList.ListFiles(EXPLORER_PATH, m_FileFilter)
-				cInfo.Text = "Folders... " & FOLDER_COUNT & "   Files... " & FILE_COUNT
-				AddIcons(EXPLORER_PATH)
-			End If
-
-			ReDim m_D_FSW_DELETE(0)
-			Me.Cursor = Cursors.Default
-
-		End If
+		End SyncLock
 	End Sub
 
 	''' <summary>
@@ -1150,9 +1167,8 @@ Partial Public Class NavA
 					intIdx = intIdx + 2
 				Next intIdx
 				'check for no change in disconnected items exit without causing an error
+				NETWORK_OBJECTS = Replace(NETWORK_OBJECTS, lSavedNetObjects, "", 1, -1, CompareMethod.Text)
 			End If
-
-			NETWORK_OBJECTS = Replace(NETWORK_OBJECTS, lSavedNetObjects, "", 1, -1, CompareMethod.Text)
 
 			Return ""
 		End Get

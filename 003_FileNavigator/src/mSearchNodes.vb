@@ -135,9 +135,9 @@ Module mSearchNodes
 
                     Case "CREATE_FOLDER"
 
-                        ' A node that is not visible gets no new child, and the search then goes
-                        ' on into it.
-                        If tnSubNode.IsVisible = True Then
+                        ' A node whose parent is not expanded has not read its own children yet,
+                        ' so it gets no new child, and the search then goes on into it.
+                        If tnTreeNode.IsExpanded = True Then
                             ' With SHGFI_SYSICONINDEX, iIcon is an index in the system image list,
                             ' used here for both the normal and the selected image.
                             SHGetFileInfo(stPathToSearchFor & stPathToAdd, 0, sSelector, Marshal.SizeOf(sSelector), fFlags)
@@ -150,11 +150,10 @@ Module mSearchNodes
 
                     Case "RENAME_FOLDER"
 
-                        ' Expanding the parent lets the matched child pass the IsVisible check
-                        ' below.
+                        ' Expanding the parent lets the matched child pass the check below.
                         tnTreeNode.Expand()
 
-                        If tnSubNode.IsVisible = True Then
+                        If tnTreeNode.IsExpanded = True Then
                             tnSubNode.Text = stPathToAdd
                             Return True
                         End If
@@ -169,9 +168,8 @@ Module mSearchNodes
 
             End If
 
-            ' The result of the recursive call is not used, so a command carried out on a deeper
-            ' node still leaves this call returning False.
-            SearchTreeNodes(stCommand, tnSubNode, stPathToSearchFor, stPathToAdd)
+            ' A command carried out on a deeper node ends the search here too.
+            If SearchTreeNodes(stCommand, tnSubNode, stPathToSearchFor, stPathToAdd) Then Return True
 
         Next tnSubNode
 

@@ -13,8 +13,8 @@ Function GetUNCExplorerPath(ByVal stPath As String) As String
   inPosArr(1) = InStr(stPath, ")", CompareMethod.Text)
   inPosArr(2) = InStr(stPath, "My Computer", CompareMethod.Text)
   inPosArr(3) = InStr(stPath, "My Network Drives", CompareMethod.Text)
-  If inPosArr(2) > 0 Then
-    If Right(stComputer, 1) <> "\" Then
+  If inPosArr(2) > 0 And inPosArr(0) > 0 Then
+    If Right(stPath, 1) <> "\" Then
        GetUNCExplorerPath = stComputer & Mid(stPath, inPosArr(1) + 1, Len(stPath)) & "\"
     Else
        GetUNCExplorerPath = stComputer & Mid(stPath, inPosArr(1) + 1, Len(stPath))

@@ -71,6 +71,10 @@ Module mWinAPI
   ''' pszPath goes as a plain string, so Nothing (vbNullString) reaches the DLL as NULL.
   ''' </summary>
   Public Declare Auto Function SHGetFileInfo Lib "shell32.dll" (<MarshalAs(UnmanagedType.LPTStr)> ByVal pszPath As String, ByVal dwFileAttributes As Integer, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, ByVal uFlags As Integer) As IntPtr
+  ''' <summary>
+  ''' With SHGFI.PIDL the item-id list itself goes in place of the path.
+  ''' </summary>
+  Public Declare Auto Function SHGetFileInfo Lib "shell32.dll" (ByVal pidl As IntPtr, ByVal dwFileAttributes As Integer, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, ByVal uFlags As Integer) As IntPtr
   Public Declare Auto Function SendMessage Lib "user32" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
   Public Declare Auto Function WNetConnectionDialog Lib "mpr.dll" (ByVal hwnd As Integer, ByVal dwType As Integer) As Integer
   Public Declare Auto Function WNetDisconnectDialog Lib "mpr.dll" (ByVal hwnd As Integer, ByVal dwType As Integer) As Integer

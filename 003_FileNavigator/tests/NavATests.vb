@@ -130,4 +130,16 @@ Public Class NavATests
             Assert.Equal(FullListing, Names())
         Next
     End Sub
+
+    <Fact>
+    Public Sub CollapsingAnotherFolderKeepsTheListedFolderCurrent()
+        Directory.CreateDirectory(Path.Combine(Folder, "beta", "gamma"))
+        Nav.p_UNC_PATH = WindowsFolder
+        Dim beta As TreeNode = Tree.SelectedNode.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "beta")
+        beta.Expand()
+        beta.Collapse()
+        Assert.Equal(WindowsFolder, Nav.p_UNC_PATH)
+        Click("notes.txt")
+        Assert.Equal(WindowsFolder & "notes.txt", Nav.FilePath)
+    End Sub
 End Class

@@ -3,8 +3,7 @@ Imports Xunit
 Public Class mSearchNodesTests
 
     ''' <summary>
-    ''' Desktop > My Computer > Local Disk (C:) > Windows > System32, shown in a form so that
-    ''' visibility counts.
+    ''' Desktop > My Computer > Local Disk (C:) > Windows > System32, shown in a form.
     ''' </summary>
     Private Shared Function BuildTree(ByVal form As Form) As TreeView
         Dim tree As New TreeView With {.Dock = DockStyle.Fill}
@@ -21,8 +20,8 @@ Public Class mSearchNodesTests
             Dim drive As TreeNode = tree.Nodes(0).Nodes(0).Nodes(0)
             Dim windows As TreeNode = drive.Nodes(0)
 
-            ' found below the node searched: carried out, but only the matching level answers True
-            Assert.False(SearchTreeNodes("EXPAND_NODE", tree.Nodes(0), "C:\Windows", Nothing))
+            ' found below the node searched: carried out, and the answer comes back up
+            Assert.True(SearchTreeNodes("EXPAND_NODE", tree.Nodes(0), "C:\Windows", Nothing))
             Assert.True(windows.IsExpanded)
             Assert.True(SearchTreeNodes("COLLAPSE_NODE", drive, "C:\Windows\", Nothing))
             Assert.False(windows.IsExpanded)

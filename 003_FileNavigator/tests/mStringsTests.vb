@@ -10,6 +10,7 @@ Public Class mStringsTests
         Assert.Equal("\\HOST\share\", GetUNCExplorerPath("Desktop\My Network Drives\HOST\(\\HOST\share)"))
         Assert.Equal("Desktop\My Network Drives\HOST\", GetUNCExplorerPath("Desktop\My Network Drives\HOST"))
         Assert.Equal("", GetUNCExplorerPath("Desktop\Recycle Bin"))
+        Assert.Equal("", GetUNCExplorerPath("Desktop\My Computer"))
 
         Assert.Equal("C:\Windows\", StripUNCExtension("C:\Windows\System32"))
         Assert.Equal("C:\", StripUNCExtension("C:\"))
