@@ -47,7 +47,8 @@ namespace BriviNix.ElementsEx
 
 			// Paint the background
 			if (BackgroundImage == null){
-				g.FillRectangle(new SolidBrush(BackColor), r);
+				using (SolidBrush brush = new SolidBrush(BackColor))
+					g.FillRectangle(brush, r);
 			} else if (_bgImageDrawStyle == BackgroundImageDrawStyle.Tile) {
 				TextureBrush brush = new TextureBrush(BackgroundImage);
 				g.FillRectangle(brush, r);

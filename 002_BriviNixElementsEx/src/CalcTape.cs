@@ -88,6 +88,7 @@ namespace BriviNix.ElementsEx
 					int start = dRect.Left +4;
 					int height = dRect.Top + dRect.Height/2;
 					e.Graphics.DrawLine(pen, start, height, dRect.Right-4, height);
+					pen.Dispose();
 					return;
 				}
 
@@ -98,6 +99,7 @@ namespace BriviNix.ElementsEx
 				int y = dRect.Top;
 				e.Graphics.DrawString(label, Font, myBrush, 
 					x_start, y);
+				myBrush.Dispose();
 			}
 		}
 

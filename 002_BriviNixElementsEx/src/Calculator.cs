@@ -554,7 +554,8 @@ namespace BriviNix.ElementsEx
 				r = cDisplay;
 			}
 
-			e.Graphics.FillRectangle(new SolidBrush(_displayColor), r);
+			using (SolidBrush displayBrush = new SolidBrush(_displayColor))
+				e.Graphics.FillRectangle(displayBrush, r);
 			switch (_borderStyle)
 			{
 				case CalculatorBorderStyle.Fixed3D :
@@ -582,7 +583,10 @@ namespace BriviNix.ElementsEx
 			int x = r.Left + (r.Width - CanvasUtilities.TextWidth(cEngine.DisplayText, font, e.Graphics)) - 4;
 			int y = r.Top + (r.Height - CanvasUtilities.TextHeight(cEngine.DisplayText, font, e.Graphics)) / 2;
 
-			e.Graphics.DrawString(cEngine.DisplayText, font, new SolidBrush(_displayTextColor), x, y);
+			using (SolidBrush textBrush = new SolidBrush(_displayTextColor))
+				e.Graphics.DrawString(cEngine.DisplayText, font, textBrush, x, y);
+			if (font != Font)
+				font.Dispose();
 			
 			// Draw buttons
 			for (int i = 0; i<29; i++)
@@ -630,6 +634,7 @@ namespace BriviNix.ElementsEx
 						y += 1;
 					}
 					e.Graphics.DrawString(text, Font, brush, x, y);
+					brush.Dispose();
 				}
 			}
 		}
@@ -638,9 +643,9 @@ namespace BriviNix.ElementsEx
 		{
 			for (int i = 0; i<29; i++)
 			{
-				// The first key containing the point wins, and only one pressed key is tracked at
-				// a time.
-				if (cButtons[i].ContainsPoint(e.X, e.Y))
+				// The first shown key containing the point wins, and only one pressed key is
+				// tracked at a time.
+				if (cButtons[i].Visible && cButtons[i].ContainsPoint(e.X, e.Y))
 				{
 					cLastBtnPressed = cButtons[i];
 					cLastBtnPressed.Pressed = true;
@@ -1018,6 +1023,7 @@ namespace BriviNix.ElementsEx
 
 			g = CreateGraphics();
 			textHeight = CanvasUtilities.TextHeight("W", Font, g);
+			g.Dispose();
 		
 			// Display height follows the font: the height of "W" plus 6 pixels.
 			cDisplay.Height = textHeight + 6;

@@ -65,13 +65,15 @@ namespace BriviNix.ElementsEx
           DrawBevel(g, r, SystemColors.ControlDarkDark, SystemColors.ControlDarkDark);
           break;
         case BorderStyle.Ridge:
-          g.DrawRectangle(new Pen(SystemColors.ControlDark), r.X, r.Y, r.Width + 1, r.Height + 1);
+          using (Pen pen = new Pen(SystemColors.ControlDark))
+            g.DrawRectangle(pen, r.X, r.Y, r.Width + 1, r.Height + 1);
           DrawBevel(g, new Rectangle(r.X + 1, r.Y + 1, r.Width, r.Height), SystemColors.ControlDark, SystemColors.ControlDark);
           DrawBevel(g, new Rectangle(r.X, r.Y, r.Width, r.Height), SystemColors.ControlLightLight, SystemColors.ControlLightLight);
           ResizeRect(ref r, 1, false);
           break;
         case BorderStyle.Groove:
-          g.DrawRectangle(new Pen(SystemColors.ControlLightLight), r.X, r.Y, r.Width + 1, r.Height + 1);
+          using (Pen pen = new Pen(SystemColors.ControlLightLight))
+            g.DrawRectangle(pen, r.X, r.Y, r.Width + 1, r.Height + 1);
           DrawBevel(g, new Rectangle(r.X + 1, r.Y + 1, r.Width, r.Height), SystemColors.ControlLightLight, SystemColors.ControlLightLight);
           DrawBevel(g, new Rectangle(r.X, r.Y, r.Width, r.Height), SystemColors.ControlDark, SystemColors.ControlDark);
           ResizeRect(ref r, 1, false);

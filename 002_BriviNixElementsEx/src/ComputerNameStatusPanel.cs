@@ -62,7 +62,9 @@ namespace BriviNix.ElementsEx
 			stringFormat.FormatFlags		|= StringFormatFlags.NoWrap;
 
 			Text = System.Environment.MachineName;
-			g.DrawString(Text,Font,new SolidBrush(ForeColor),textRect,stringFormat);
+			using (SolidBrush brush = new SolidBrush(ForeColor))
+				g.DrawString(Text,Font,brush,textRect,stringFormat);
+			stringFormat.Dispose();
 		}  
 
 		internal override void SizeSelfToContents()

@@ -684,7 +684,11 @@ namespace BriviNix.ElementsEx
                     DirectoryInfo[] subDirs = selectedNode.DirInfo.GetDirectories();
                     AddDirs(selectedNode, subDirs, true);
                 }
-                catch {;}
+                catch (Exception e)
+                {
+                    if (directoryError != null)
+                        directoryError(this, new DirectoryErrorEventArgs(e));
+                }
 
                 if (selectedNode.RefreshRequired)
                     selectedNode.RefreshRequired = false;
@@ -811,7 +815,8 @@ namespace BriviNix.ElementsEx
 
         /// <summary>
         /// e.Name is relative to the watched drive and may hold several segments. Only the last one
-        /// is the node's new Text, e.g. "Users\Bob\New" gives "New".
+        /// is the node's new Text, e.g. "Users\Bob\New" gives "New". The node is changed through
+        /// Invoke, on the tree's own thread, and reads its folder, and its subfolders, anew.
         /// </summary>
         private void watcher_RenamedEvent(Object sender, RenamedEventArgs e)
         {
@@ -820,7 +825,14 @@ namespace BriviNix.ElementsEx
             if (changedNode != null)
             {
                 string[] names = e.Name.Split(Path.DirectorySeparatorChar);
-                changedNode.Text = names[names.Length-1];
+                if(!IsHandleCreated)
+                    RecreateHandle();
+                this.Invoke((MethodInvoker)delegate
+                {
+                    changedNode.Text = names[names.Length-1];
+                    changedNode.DirInfo = new DirectoryInfo(e.FullPath);
+                    changedNode.RefreshRequired = true;
+                });
             }
         }
 

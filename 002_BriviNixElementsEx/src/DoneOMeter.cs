@@ -33,11 +33,11 @@ namespace BriviNix.ElementsEx
         {
             // The whole meter is composed off-screen by GetControlImage and copied in one draw
             // call.
-            Image backImage = GetControlImage(e.Graphics);
-            e.Graphics.DrawImage(backImage,
-                new Rectangle(0, 0, Width, Height),
-                0, 0, Width, Height,
-                GraphicsUnit.Pixel);
+            using (Image backImage = GetControlImage(e.Graphics))
+                e.Graphics.DrawImage(backImage,
+                    new Rectangle(0, 0, Width, Height),
+                    0, 0, Width, Height,
+                    GraphicsUnit.Pixel);
 
 
         }
@@ -321,6 +321,8 @@ namespace BriviNix.ElementsEx
                         0, 0, 1, bgRect.Height,
                         GraphicsUnit.Pixel);
                 }
+                gp.Dispose();
+                imgPiece.Dispose();
             }
             else
             {
@@ -456,6 +458,8 @@ namespace BriviNix.ElementsEx
                             boundary.Width, boundary.Height,
                             GraphicsUnit.Pixel);
                     }
+                    gArea.Dispose();
+                    area.Dispose();
                 }
                 else
                 {
@@ -465,9 +469,12 @@ namespace BriviNix.ElementsEx
                         textRect.Width, textRect.Height,
                         GraphicsUnit.Pixel);
                 }
+                gText.Dispose();
+                textPart.Dispose();
             }
 
-            // A new bitmap is built on every call.
+            // A new bitmap is built on every call; the caller disposes it.
+            bg.Dispose();
             return buffer;
         }
     }

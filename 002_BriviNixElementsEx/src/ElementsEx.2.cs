@@ -157,7 +157,8 @@ namespace BriviNix.ElementsEx
 			Rectangle r = new Rectangle(0,0,Width - 1,Height - 1);
 			if (BackgroundImage == null)
 			{
-				e.Graphics.FillRectangle(new SolidBrush(BackColor),r);
+				using (SolidBrush brush = new SolidBrush(BackColor))
+					e.Graphics.FillRectangle(brush,r);
 			}
 			CanvasUtilities.DrawBorder(e.Graphics,ref r,_borderStyle);
 			
@@ -193,7 +194,8 @@ namespace BriviNix.ElementsEx
 						_SizingGripArea.Height -= 2;
 					}
 
-					g.FillRectangle(new SolidBrush(BackColor),_SizingGripArea);
+					using (SolidBrush brush = new SolidBrush(BackColor))
+						g.FillRectangle(brush,_SizingGripArea);
 					switch(this.SizingGripStyle)
 					{
 						default:
@@ -238,6 +240,7 @@ namespace BriviNix.ElementsEx
 								tx = _SizingGripArea.X + _SizingGripArea.Width - _SizingHandleImage.Height - 1;
 								Rectangle dest = new Rectangle(tx,ty,_SizingHandleImage.Height,_SizingHandleImage.Height);
 								g.DrawImage(_SizingHandleImage,dest,0,0,dest.Width,dest.Height,GraphicsUnit.Pixel,ImageAttrs);
+								ImageAttrs.Dispose();
 							}
 							break;
 
@@ -380,6 +383,7 @@ namespace BriviNix.ElementsEx
 				this.Parent.Update();
 				_ClickPoint = new Point(e.X, _ClickPoint.Y);
 			}						
+			base.OnMouseMove(e);
 		}
 
 		protected override void OnMouseDown(MouseEventArgs e)
@@ -392,12 +396,14 @@ namespace BriviNix.ElementsEx
 				_OriginalSize = this.Parent.Size;
 				_ParentSize   = this.Parent.Size;
 			}
+			base.OnMouseDown(e);
 		}
 
 		protected override void OnMouseUp(MouseEventArgs e)
 		{
 			_MouseSizing = false;
 			this.Capture = false;
+			base.OnMouseUp(e);
 		}
 
 	

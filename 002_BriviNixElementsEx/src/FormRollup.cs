@@ -431,10 +431,10 @@ namespace BriviNix.ElementsEx
 						// OldFormHeight is the height recorded in Register, not the height at the
 						// time of rolling up.
 						_connectedForm.Height = OldFormHeight;
-						ChangeSystemMenuItemText("Roll Up");
-						_rolledUp = false;
-						if (Host!=null) Host.OnRollDown();
 					}
+					ChangeSystemMenuItemText("Roll Up");
+					_rolledUp = false;
+					if (Host!=null) Host.OnRollDown();
 				}
 				finally
 				{
@@ -481,6 +481,8 @@ namespace BriviNix.ElementsEx
 			}
 			protected void FormResize (object sender, EventArgs e)
 			{
+				// Rolling up and down records the state it leaves itself.
+				if (inRollUp) return;
 				if (_connectedForm.WindowState == FormWindowState.Maximized) 
 				{
 					formState = FormWindowState.Maximized;
@@ -493,15 +495,17 @@ namespace BriviNix.ElementsEx
 				{
 					// A later resize in Normal state that opens the client area clears the flag.
 					// RollUp's own height change leaves only the caption, even when the window
-					// system reports it later (X11 does), so that change does not clear it.
+					// system reports it later (X11 does), so that change neither clears it nor
+					// overwrites the state the form was rolled up from.
 					if (RolledUp && _connectedForm.ClientSize.Height > 1) _rolledUp = false;
-					formState = FormWindowState.Normal;
+					if (!RolledUp) formState = FormWindowState.Normal;
 				}
 			}
 			public bool PreFilterMessage(ref Message m) 
 			{
 				if (_connectedForm==null) return false;
-				if (m.Msg == (int) WindowsMessage.WM_SYSCOMMAND)
+				// Every filter of the thread sees the command, so only the one for its form acts on it.
+				if (m.Msg == (int) WindowsMessage.WM_SYSCOMMAND && m.HWnd == _connectedForm.Handle)
 				{
 					// The low four bits of a WM_SYSCOMMAND wParam are reserved for the system, so
 					// they are masked off. IDM_ROLLUP (0x1000) keeps its low four bits zero so

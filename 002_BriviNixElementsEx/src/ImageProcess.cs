@@ -123,6 +123,8 @@ namespace BriviNix.ElementsEx
          {
             case DrawStyle.UseImage:
             case DrawStyle.None:
+               g.Dispose();
+               attributes.Dispose();
                return srcImage;
             case DrawStyle.Light:
                colormatrix.Matrix00 = 1f;
@@ -230,6 +232,8 @@ namespace BriviNix.ElementsEx
             new Rectangle(0, 0, srcImage.Width, srcImage.Height), 
             0, 0, srcImage.Width, srcImage.Height, GraphicsUnit.Pixel, 
             attributes);
+         g.Dispose();
+         attributes.Dispose();
          return dstImage;
       }
    }

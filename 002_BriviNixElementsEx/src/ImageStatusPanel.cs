@@ -112,6 +112,14 @@ namespace BriviNix.ElementsEx
 			}
 		}
 
+		/// <summary>
+		/// The panel's background and border alone, for a panel that draws its image itself.
+		/// </summary>
+		internal void PaintPanelBackground(Rectangle r, Graphics g)
+		{
+			base.PaintSelf(r, g);
+		}
+
 		internal override void SizeSelfToContents()
 		{
 			int textWidth = CanvasUtilities.TextWidth(Text, Font, CreateGraphics());

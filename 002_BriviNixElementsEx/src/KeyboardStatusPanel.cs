@@ -55,7 +55,8 @@ namespace BriviNix.ElementsEx
 
 		internal override void PaintSelf(Rectangle r, Graphics g)
 		{
-			base.PaintSelf(r, g);
+			// the key segments are cut from the image strip below, so the whole strip is not drawn
+			PaintPanelBackground(r, g);
 
 			int textHeight = CanvasUtilities.TextHeight(Text,Font,g);
 			int textWidth  = CanvasUtilities.TextWidth(Text,Font,g);
@@ -173,6 +174,13 @@ namespace BriviNix.ElementsEx
 			this.Image = Utilities.LoadBitmap("KbStatus.bmp");
 			base.AutoSize = StatusBarPanelAutoSize.Contents;
 			Application.Idle			+= new EventHandler(OnIdle);
+		}
+
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing)
+				Application.Idle -= new EventHandler(OnIdle);
+			base.Dispose(disposing);
 		}
 	}
 }

@@ -39,7 +39,7 @@ namespace BriviNix.ElementsEx {
 			set { 
 				_flashColon = value; 
 				if (!_flashColon) {
-					_colonVisible = false;
+					_colonVisible = true;
 				}
 			}
 		}

@@ -597,7 +597,8 @@ namespace BriviNix.ElementsEx
                 CanvasUtilities.DrawBorder(e.Graphics, ref r, _borderStyle);
             }
 
-            e.Graphics.FillRectangle(new SolidBrush(this.BackColor), r);
+            using (SolidBrush brush = new SolidBrush(this.BackColor))
+                e.Graphics.FillRectangle(brush, r);
 
             string discreteText = _mode.DisplayText(this);
 

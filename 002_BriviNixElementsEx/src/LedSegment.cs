@@ -56,6 +56,10 @@ namespace BriviNix.ElementsEx {
 			set {
 				if (_style.StyleName != value) {
 					_style = LedLabel.FindSegmentStyle(value);
+					// another style also sizes its characters differently
+					if (StyleChanged != null) {
+						StyleChanged(this, EventArgs.Empty);
+					}
 					if (SizeChanged != null) {
 						SizeChanged(this, EventArgs.Empty);
 					}

@@ -88,7 +88,7 @@ namespace BriviNix.ElementsEx
       {
          get
          {
-            if (!pop.Visible)
+            if (pop == null || !pop.Visible)
             {
                _text = calc.Text;
             }
@@ -265,6 +265,7 @@ namespace BriviNix.ElementsEx
       {
          rBtn = new Rectangle(Width - cDefBtnWidth + 1, 2, cDefBtnWidth - 3, Height - 4);
          Refresh();
+         base.OnResize(e);
       }
       private void SetPopupLocation()
       {

@@ -40,6 +40,8 @@ namespace BriviNix.ElementsEx
 		{
 			base.Insert(index, value);
 			value.Collection = this;
+			if(Owner != null)
+				(Owner as OutlookBar).Invalidate();
 		}
 
 		public void AddRange(OutlookBarPanel[] values)
@@ -121,6 +123,8 @@ namespace BriviNix.ElementsEx
 		{
 			base.Insert(index, value);
 			value.Collection = this;
+			if(Owner != null)
+				(Owner as OutlookBar).Invalidate();
 		}
 
 		public void AddRange(OutlookBarItem[] values)

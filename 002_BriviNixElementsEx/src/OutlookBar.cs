@@ -576,8 +576,11 @@ namespace BriviNix.ElementsEx
 					Graphics backgroundGraphics	= Graphics.FromImage(_ItemAreaBackground);
 
 					TextureBrush textureBrush = new TextureBrush(this.BackgroundImage);
-					backgroundGraphics.FillRectangle(textureBrush, new Rectangle(0, 0, _ItemArea.Width, _ItemArea.Height));
+					// filled where it is copied from below
+					backgroundGraphics.FillRectangle(textureBrush, _ItemArea);
 					bmpGraphics.DrawImage(_ItemAreaBackground, _ItemArea, _ItemArea.X, _ItemArea.Y, _ItemArea.Width, _ItemArea.Height, GraphicsUnit.Pixel);
+					textureBrush.Dispose();
+					backgroundGraphics.Dispose();
 				}
 			}
 		
@@ -667,6 +670,7 @@ namespace BriviNix.ElementsEx
 				}			
 			}
 			
+			bmpGraphics.Dispose();
 			return bmp;
 		}
 		/// <summary>
@@ -693,8 +697,8 @@ namespace BriviNix.ElementsEx
 		/// <param name="e">A PaintEventArgs object that contains the event data.</param>
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			Image image = GetControlImage(e.Graphics);
-			e.Graphics.DrawImage(image, new Rectangle(0,0,Width, Height), 0,0, Width, Height, GraphicsUnit.Pixel);
+			using (Image image = GetControlImage(e.Graphics))
+				e.Graphics.DrawImage(image, new Rectangle(0,0,Width, Height), 0,0, Width, Height, GraphicsUnit.Pixel);
 		}
 		/// <summary>
 		/// This method handles mouse flyover effects.

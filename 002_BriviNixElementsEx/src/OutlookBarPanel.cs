@@ -45,7 +45,9 @@ namespace BriviNix.ElementsEx
                 if (_imageIndex != value)
                 {
                     _imageIndex = value;
-                    (_collection.Owner as OutlookBar).Invalidate();
+                    // a panel set up before it joins a bar has no bar to repaint yet
+                    if (_collection != null && _collection.Owner is OutlookBar)
+                        (_collection.Owner as OutlookBar).Invalidate();
                 }
             }
         }
@@ -60,7 +62,9 @@ namespace BriviNix.ElementsEx
                 if(_ItemStyle != value)
                 {
                     _ItemStyle = value;
-                    (_collection.Owner as OutlookBar).Invalidate();
+                    // a panel set up before it joins a bar has no bar to repaint yet
+                    if (_collection != null && _collection.Owner is OutlookBar)
+                        (_collection.Owner as OutlookBar).Invalidate();
                 }
             }
         }

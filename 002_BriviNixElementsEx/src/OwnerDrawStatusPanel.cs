@@ -31,12 +31,15 @@ namespace BriviNix.ElementsEx
 		{
 			Rectangle rect = new Rectangle(Left,Top,Width,Height);
 			StatusBar sb =  Collection.Owner as StatusBar;
-			StatusPanelOwnerEventArgs sarg = new StatusPanelOwnerEventArgs(sb.CreateGraphics(),rect,this);
 			if(sb != null)
 			{
-				sb.FireOwnerSizePanel(sarg);
+				using (Graphics g = sb.CreateGraphics())
+				{
+					StatusPanelOwnerEventArgs sarg = new StatusPanelOwnerEventArgs(g,rect,this);
+					sb.FireOwnerSizePanel(sarg);
+					Width = sarg.Rectangle.Width;
+				}
 			}
-			Width = sarg.Rectangle.Width;
 
 		}
 

@@ -102,9 +102,11 @@ namespace BriviNix.ElementsEx {
 					}
 					Point[] points = GetRelativePoints(args, i);
 					if (args.SegmentSize > 1) {
-						args.Graphics.FillPolygon(new SolidBrush(foreColor), points, FillMode.Alternate);
+						using (SolidBrush brush = new SolidBrush(foreColor))
+						args.Graphics.FillPolygon(brush, points, FillMode.Alternate);
 					} else {
-						args.Graphics.DrawLine(new Pen(foreColor), points[0], points[1]);
+						using (Pen pen = new Pen(foreColor))
+						args.Graphics.DrawLine(pen, points[0], points[1]);
 					}
 				}
 				return true;

@@ -124,9 +124,9 @@ namespace BriviNix.ElementsEx {
                             cs.OnComponentChanging(extendee, null);
                     }
                 }
+                if (value == null)
+                    value = new SkinInfo(this.DesignMode, extendee);
                 if (skin == null) {
-                    if (value == null)
-                        value = new SkinInfo(this.DesignMode, extendee);
                     value.Register(extendee);
                     skins.Add(extendee, value);
                 } else {

@@ -57,8 +57,12 @@ namespace BriviNix.ElementsEx
         // used to manage painting
         private bool registered = false;
         private Image _currentImage = null;
+        // the tinted copy of one of the skin's images, while it is the current image
+        private Image _tintedImage = null;
         // determine if we are in designtime
         private bool designMode = false;
+        // the designer is asked once whether to drop a skinned form's border
+        private bool borderQuestionAsked = false;
         //to prevent recursion
         private bool resizing = false;
 
@@ -155,10 +159,10 @@ namespace BriviNix.ElementsEx
             get{return _skinnedControl;}
             set{
                 
-                // if the user sets the control to null
+                // if the user sets another control, or null,
                 // then we need to clear up all the old
                 // references to our event handlers
-                if(value == null && registered){ Deregister(); }
+                if(value != _skinnedControl && registered){ Deregister(); }
                 _skinnedControl = value;
 
                 // If the user sets a valid control then
@@ -319,11 +323,16 @@ namespace BriviNix.ElementsEx
                 {
                     if (designMode && Enabled)
                     {
-                        // At design time the border is removed only if the user agrees. At run
-                        // time it is removed without asking.
-                        if (MessageBox.Show("Showing a border on shaped forms can cause controls displayed on the form to show up in unexpected locations.  Do you want to fix this problem now?", "Shaped form problem", MessageBoxButtons.YesNo) == DialogResult.Yes)
+                        // At design time the border is removed only if the user agrees, and the
+                        // user is asked once, not on every repaint. At run time it is removed
+                        // without asking.
+                        if (!borderQuestionAsked)
                         {
-                            f.FormBorderStyle = FormBorderStyle.None;
+                            borderQuestionAsked = true;
+                            if (MessageBox.Show("Showing a border on shaped forms can cause controls displayed on the form to show up in unexpected locations.  Do you want to fix this problem now?", "Shaped form problem", MessageBoxButtons.YesNo) == DialogResult.Yes)
+                            {
+                                f.FormBorderStyle = FormBorderStyle.None;
+                            }
                         }
                     }
                     else
@@ -534,6 +543,8 @@ namespace BriviNix.ElementsEx
 			registered = true;
         }
         public void Register(Control control){
+            // a skin registered to another control lets that one go first
+            if(control != _skinnedControl){ Deregister(); }
             _skinnedControl = control;
             Register();
         }
@@ -559,6 +570,7 @@ namespace BriviNix.ElementsEx
                 _skinnedControl.MouseUp -= ControlMouseUpHandler;
                 _skinnedControl.MouseEnter -= ControlMouseEnterHandler;
                 _skinnedControl.MouseLeave -= ControlMouseLeaveHandler;
+                _skinnedControl.Disposed -= ControlDisposedHandler;
                 _skinnedControl.GotFocus -= ControlGotFocusHandler;
                 _skinnedControl.LostFocus -= ControlLostFocusHandler;
                 _skinnedControl.SizeChanged -= ControlSizeChangedHandler;
@@ -764,6 +776,10 @@ namespace BriviNix.ElementsEx
 
 
             CurrentImage = imageInfo.BaseImage;
+            // a tinted copy made for the image shown until now is not needed again
+            if (_tintedImage != null && _tintedImage != CurrentImage) _tintedImage.Dispose();
+            _tintedImage = (CurrentImage != _activeImage && CurrentImage != _inactiveImage
+                && CurrentImage != _inactiveMouseOverImage && CurrentImage != _activeMouseLeaveImage) ? CurrentImage : null;
             // cause a re-draw
             _skinnedControl.Refresh();
 

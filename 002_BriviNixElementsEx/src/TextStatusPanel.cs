@@ -56,7 +56,9 @@ namespace BriviNix.ElementsEx
 			StringFormat	stringFormat	= new StringFormat();
 			stringFormat.FormatFlags		|= StringFormatFlags.NoWrap;	
 
-			g.DrawString(Text,Font,new SolidBrush(ForeColor),textRect,stringFormat);
+			using (SolidBrush brush = new SolidBrush(ForeColor))
+				g.DrawString(Text,Font,brush,textRect,stringFormat);
+			stringFormat.Dispose();
 		}
 
 		internal override void SizeSelfToContents()

@@ -109,6 +109,9 @@ namespace BriviNix.ElementsEx.Tests
 			Directory.Move(Path.Combine(_folder, "sub"), Path.Combine(_folder, "moved"));
 			Watched("watcher_RenamedEvent", new RenamedEventArgs(WatcherChangeTypes.Renamed, "/", Path.Combine(relative, "moved"), Path.Combine(relative, "sub")));
 			Assert.Equal(new[] { "full", "moved" }, Texts(node));
+			TreeNode moved = Reach(Path.Combine(_folder, "moved"));
+			Assert.Equal(Path.Combine(_folder, "moved"), _tree.FullPathName);
+			Assert.Equal(new[] { "deeper" }, Texts(moved));
 		}
 
 		[Fact]

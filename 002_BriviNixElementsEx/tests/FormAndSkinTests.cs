@@ -182,5 +182,128 @@ namespace BriviNix.ElementsEx.Tests
 			PropertyDescriptorCollection properties = appearance.Converter.GetProperties(null, edit.CalculatorAppearance, null);
 			Assert.Contains("DisplayColor", properties.Cast<PropertyDescriptor>().Select(p => p.Name));
 		}
+
+		[Fact]
+		public void RollCommandFromOneFormsMenuRollsOnlyThatForm()
+		{
+			using (Form first = new Form { Height = 300 })
+			using (Form second = new Form { Height = 300 })
+			using (FormRollup rollup = new FormRollup())
+			{
+				first.Show();
+				second.Show();
+				rollup.SetRollupEnabled(first, true);
+				rollup.SetRollupEnabled(second, true);
+				// every message filter of the thread sees the command sent to the second form
+				Message command = Message.Create(second.Handle, 0x0112, (IntPtr)0x1000, IntPtr.Zero);
+				System.Collections.Hashtable forms = StatusBarTests.Field<System.Collections.Hashtable>(rollup, "formRollups");
+				foreach (Form form in new[] { first, second })
+					((IMessageFilter)forms[form]).PreFilterMessage(ref command);
+				Assert.False(rollup.GetRolledUp(first));
+				Assert.True(rollup.GetRolledUp(second));
+			}
+		}
+
+		[Fact]
+		public void SkinMovesToAnotherFormAndAResetSkinReplacesIt()
+		{
+			using (Form first = new Form())
+			using (Form second = new Form())
+			using (Form third = new Form())
+			using (ShapedControl shaper = new ShapedControl())
+			{
+				first.Show();
+				second.Show();
+				third.Show();
+				SkinInfo skin = new SkinInfo { ActiveTransColorSource = TransparentColorSource.UpperLeftPixel };
+				skin.ActiveImage = Shape();
+				skin.Enabled = true;
+				skin.SkinnedControl = first;
+				Assert.NotNull(first.Region);
+				skin.SkinnedControl = second;
+				Assert.Null(first.Region);
+				Assert.Equal(new Size(100, 60), second.Size);
+				Assert.NotNull(second.Region);
+				skin.Register(third);
+				Assert.Null(second.Region);
+				Assert.Same(third, skin.SkinnedControl);
+				Assert.NotNull(third.Region);
+
+				shaper.SetSkin(third, skin);
+				shaper.SetSkin(third, null);
+				Assert.Null(third.Region);
+				Assert.NotSame(skin, shaper.GetSkin(third));
+				Assert.Same(third, shaper.GetSkin(third).SkinnedControl);
+			}
+		}
+
+		[Fact]
+		public void DesignerIsAskedOnceToDropTheBorderOfASkinnedForm()
+		{
+			using (Form form = new Form())
+			{
+				SkinInfo skin = new SkinInfo(true, form);
+				skin.ActiveImage = Shape();
+				skin.Enabled = true;
+				skin.Register();
+				int asked = 0;
+				Timer timer = new Timer { Interval = 100 };
+				timer.Tick += delegate
+				{
+					foreach (Form f in Application.OpenForms.Cast<Form>().ToArray())
+						if (f.GetType().Name == "MessageBoxForm")
+						{
+							// "No" the first time; a question asked again is answered "Yes", which ends it
+							asked++;
+							f.Controls.OfType<Button>().Single(b => b.Text == (asked == 1 ? "No" : "Yes")).PerformClick();
+						}
+				};
+				timer.Start();
+				form.Show();
+				form.Refresh();
+				form.Refresh();
+				timer.Stop();
+				Assert.Equal(1, asked);
+				Assert.NotEqual(FormBorderStyle.None, form.FormBorderStyle);
+			}
+		}
+
+		[Fact]
+		public void SkinEditorTurnsAwayAFileThatIsNoImage()
+		{
+			string notImage = System.IO.Path.GetTempFileName();
+			System.IO.File.WriteAllText(notImage, "no image");
+			SkinInfo skin = new SkinInfo();
+			skin.ActiveImage = Shape();
+			using (SkinPropertyEditor editor = new SkinPropertyEditor())
+			{
+				editor.LoadSkinInfo(skin);
+				editor.Show();
+				Application.DoEvents();
+				string message = null;
+				Timer timer = new Timer { Interval = 200 };
+				timer.Tick += delegate
+				{
+					foreach (Form f in Application.OpenForms.Cast<Form>().ToArray())
+						if (f.GetType().Name == "DialogForm")
+						{
+							// the file dialog: the name typed in, then Open
+							f.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle != ComboBoxStyle.DropDownList).Text = notImage;
+							f.Controls.OfType<Button>().Single(b => b.Text == "Open").PerformClick();
+						}
+						else if (f.GetType().Name == "MessageBoxForm")
+						{
+							message = (string)f.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(f);
+							f.Controls.OfType<Button>().Single(b => b.Text == "OK").PerformClick();
+						}
+				};
+				timer.Start();
+				StatusBarTests.Field<Button>(editor, "btnLoad").PerformClick();
+				timer.Stop();
+				System.IO.File.Delete(notImage);
+				Assert.Contains("is not an image that can be loaded", message);
+				Assert.Same(skin.ActiveImage, editor.SkinInfo.ActiveImage);
+			}
+		}
 	}
 }

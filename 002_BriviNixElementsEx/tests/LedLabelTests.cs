@@ -49,5 +49,19 @@ namespace BriviNix.ElementsEx.Tests
 				Assert.Equal(led.Segment.CharacterHeight + 4, led.Height);
 			}
 		}
-	}
+
+		[Fact]
+		public void ClockWithoutFlashingShowsItsColonSteadily()
+		{
+			using (LedLabel led = new LedLabel())
+			{
+				foreach (LedBaseClockMode clock in new LedBaseClockMode[] { new LedClockMode(), new Led24HourClockMode() })
+				{
+					clock.FlashColon = false;
+					Assert.Contains(":", clock.DisplayText(led));
+					Assert.Contains(":", clock.DisplayText(led));
+				}
+			}
+		}
+}
 }

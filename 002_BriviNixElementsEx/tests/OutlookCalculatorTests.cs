@@ -165,6 +165,24 @@ namespace BriviNix.ElementsEx.Tests
 				Type(calc, "\u001b9");
 				calc.Paste();
 				Assert.Equal(0.25, calc.Value);
+
+				Func<CalculatorButton, object> button = key => ((Array)ButtonsField.GetValue(calc)).GetValue((int)key);
+				Func<object, string, object> read = (b, name) => b.GetType().GetProperty(name).GetValue(b, null);
+				Rectangle clear = (Rectangle)read(button(CalculatorButton.Clear), "Position");
+				Rectangle store = (Rectangle)read(button(CalculatorButton.MemoryStore), "Position");
+				calc.ShowTape = false;
+				calc.ShowMemoryButtons = false;
+				pressed.Clear();
+				// a click where a hidden key stood, on no key that is shown
+				Rectangle[] shown = ((Array)ButtonsField.GetValue(calc)).Cast<object>().Where(b => (bool)read(b, "Visible")).Select(b => (Rectangle)read(b, "Position")).ToArray();
+				foreach (Rectangle r in new[] { clear, store })
+				{
+					Point pt = Enumerable.Range(r.Left, r.Width).SelectMany(x => Enumerable.Range(r.Top, r.Height).Select(y => new Point(x, y))).First(p => !shown.Any(k => k.Contains(p)));
+					Mouse(calc, "OnMouseDown", pt);
+					Mouse(calc, "OnMouseUp", pt);
+				}
+				Assert.DoesNotContain(CalculatorButton.Clear, pressed);
+				Assert.DoesNotContain(CalculatorButton.MemoryStore, pressed);
 			}
 		}
 
@@ -209,5 +227,34 @@ namespace BriviNix.ElementsEx.Tests
 				Assert.Equal(43, edit.Value);
 			}
 		}
-	}
+
+		[Fact]
+		public void NumberEditReadsItsTextBeforeItIsShown()
+		{
+			using (NumberEdit edit = new NumberEdit { Value = 12 })
+				Assert.Equal("12", edit.Text.Trim());
+		}
+
+		[Fact]
+		public void OutlookBarPanelSetUpBeforeItJoinsABarAndTheBackgroundFillsTheItemArea()
+		{
+			using (Form form = new Form { Height = 400 })
+			{
+				OutlookBarPanel panel = new OutlookBarPanel { Text = "Designed", ImageIndex = 0, ItemStyle = OutlookItemStyle.SmallIcon };
+				Bitmap background = new Bitmap(8, 8);
+				using (Graphics g = Graphics.FromImage(background))
+					g.Clear(Color.Teal);
+				OutlookBar bar = new OutlookBar { BackgroundImage = background, Dock = DockStyle.Fill };
+				form.Controls.Add(bar);
+				bar.Panels.Add(panel);
+				bar.AddPanel("Second");
+				form.Show();
+				bar.SelectedPanelIndex = 0;
+				Bitmap bmp = Realize(bar);
+				Assert.Equal(0, panel.ImageIndex);
+				// the item area lies between the two panel buttons, down to the second one
+				Assert.Equal(Color.Teal.ToArgb(), bmp.GetPixel(bar.Width / 2, bar.Panels[1].ClientRect.Top - 3).ToArgb());
+			}
+		}
+}
 }

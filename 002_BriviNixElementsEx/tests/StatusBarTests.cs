@@ -142,6 +142,8 @@ namespace BriviNix.ElementsEx.Tests
 					Color caps = bmp.GetPixel(8, 8), num = bmp.GetPixel(24, 8);
 					Assert.Equal((capsOn ? lit : unlit).ToArgb(), caps.ToArgb());
 					Assert.Equal(unlit.ToArgb(), num.ToArgb());
+					// beside the three keys the panel shows its own background, not the image strip
+					Assert.Equal(keys.BackColor.ToArgb(), bmp.GetPixel(54, 8).ToArgb());
 				}
 			}
 		}
@@ -230,5 +232,21 @@ namespace BriviNix.ElementsEx.Tests
 		{
 			return (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
 		}
-	}
+
+		[Fact]
+		public void MouseEventsOfTheBarReachItsSubscribers()
+		{
+			using (Form form = new Form())
+			{
+				StatusBar bar = ShownBar(form, new TextStatusPanel { Text = "one" });
+				List<string> events = new List<string>();
+				bar.MouseDown += (s, e) => events.Add("down");
+				bar.MouseMove += (s, e) => events.Add("move");
+				bar.MouseUp += (s, e) => events.Add("up");
+				foreach (string handler in new[] { "OnMouseDown", "OnMouseMove", "OnMouseUp" })
+					OutlookCalculatorTests.Mouse(bar, handler, new Point(5, 5));
+				Assert.Equal(new[] { "down", "move", "up" }, events.ToArray());
+			}
+		}
+}
 }

@@ -312,8 +312,8 @@ namespace BriviNix.ElementsEx.Design
                 // returned.
                 if (editorService != null)
                 {
-                    frmAbout dialog = new frmAbout();
-                    editorService.ShowDialog(dialog);
+                    using (frmAbout dialog = new frmAbout())
+                        editorService.ShowDialog(dialog);
                 }
             }
             return System.String.Format("{0} {1}", "Elements(Ex)", typeof(ExBaseComponent).Assembly.GetName().Version);

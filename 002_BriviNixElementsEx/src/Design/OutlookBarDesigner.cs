@@ -137,7 +137,8 @@ namespace BriviNix.ElementsEx.Design
 			{
 				ISelectionService selService = (ISelectionService)GetService(typeof(ISelectionService));
 				OutlookBar currentBar = selService.PrimarySelection as OutlookBar;
-				if(currentBar != null)
+				// the click belongs to this designer's bar, which must be the one selected
+				if(currentBar != null && currentBar == Control)
 				{
 					int index = currentBar.GetIndexofPanelAt(new Point((int)msg.LParam));
 					if(index > -1)

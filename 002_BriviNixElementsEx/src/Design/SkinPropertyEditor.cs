@@ -311,28 +311,36 @@ namespace BriviNix.ElementsEx.Design
 
 		private void btnLoad_Click(object sender, System.EventArgs e)
 		{
-			switch( ComboBoxToControlState( comboState.SelectedIndex ) )
+			try
 			{
-				case ControlState.Active:
-					if( openFileDialog1.ShowDialog() == DialogResult.OK )
-						_skinData.ActiveImage = Image.FromFile( openFileDialog1.FileName );
-					
-					// UpdateScreen turns this back off if the dialog was cancelled and no Active
-					// image exists.
-					_skinData.Enabled = true;
-					break;
-				case ControlState.Inactive:
-					if( openFileDialog1.ShowDialog() == DialogResult.OK )
-						_skinData.InactiveImage = Image.FromFile( openFileDialog1.FileName );
-					break;
-				case ControlState.InactiveMouseOver:
-					if( openFileDialog1.ShowDialog() == DialogResult.OK )
-						_skinData.InactiveMouseOverImage = Image.FromFile( openFileDialog1.FileName );
-					break;
-				case ControlState.ActiveMouseLeave:
-					if( openFileDialog1.ShowDialog() == DialogResult.OK )
-						_skinData.ActiveMouseLeaveImage = Image.FromFile( openFileDialog1.FileName );
-					break;
+				switch( ComboBoxToControlState( comboState.SelectedIndex ) )
+				{
+					case ControlState.Active:
+						if( openFileDialog1.ShowDialog() == DialogResult.OK )
+						{
+							_skinData.ActiveImage = Image.FromFile( openFileDialog1.FileName );
+							// A loaded Active image switches the skin on.
+							_skinData.Enabled = true;
+						}
+						break;
+					case ControlState.Inactive:
+						if( openFileDialog1.ShowDialog() == DialogResult.OK )
+							_skinData.InactiveImage = Image.FromFile( openFileDialog1.FileName );
+						break;
+					case ControlState.InactiveMouseOver:
+						if( openFileDialog1.ShowDialog() == DialogResult.OK )
+							_skinData.InactiveMouseOverImage = Image.FromFile( openFileDialog1.FileName );
+						break;
+					case ControlState.ActiveMouseLeave:
+						if( openFileDialog1.ShowDialog() == DialogResult.OK )
+							_skinData.ActiveMouseLeaveImage = Image.FromFile( openFileDialog1.FileName );
+						break;
+				}
+			}
+			catch( Exception )
+			{
+				// The "All files" filter lets any file be picked; one that is no image changes nothing.
+				MessageBox.Show( this, "'" + openFileDialog1.FileName + "' is not an image that can be loaded.", Text, MessageBoxButtons.OK, MessageBoxIcon.Error );
 			}
 			UpdateScreen();
 		}

@@ -363,7 +363,7 @@ namespace BriviNix.ElementsEx.Design
 
         private void lbMembers_SelectedIndexChanged(object sender, System.EventArgs e)
         {
-            propGrid.SelectedObject = lbPanels.Items[lbPanels.SelectedIndex];
+            propGrid.SelectedObject = lbPanels.SelectedItem;
             SetCtrlStates();
         }
 
@@ -444,6 +444,11 @@ namespace BriviNix.ElementsEx.Design
 
         private void btnCancel_Click(object sender, System.EventArgs e)
         {
+            // panels made as designer components while editing leave the design surface again
+            if (_host != null)
+                foreach (object panel in _collection)
+                    if (!_oldCollection.Contains(panel))
+                        _host.DestroyComponent((IComponent)panel);
             _collection.Clear();
             for (int i = 0; i < _oldCollection.Count; i++)
                 _collection.Add(_oldCollection[i]);

@@ -22,8 +22,8 @@ namespace BriviNix.ElementsEx.Design
 			StatusBar statusBar = (StatusBar)Control as StatusBar;
 			IDesignerHost host = (IDesignerHost)GetService(typeof(IDesignerHost));
 
-			StatusBarCollectionEditorDialog editor  = new StatusBarCollectionEditorDialog(statusBar, host);
-			editor.ShowDialog();
+			using (StatusBarCollectionEditorDialog editor  = new StatusBarCollectionEditorDialog(statusBar, host))
+				editor.ShowDialog();
 			
 			RaiseComponentChanged(TypeDescriptor.GetProperties(statusBar)["Panels"], null, statusBar.Panels);
 		}

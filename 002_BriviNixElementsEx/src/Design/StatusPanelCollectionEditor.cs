@@ -40,9 +40,9 @@ namespace BriviNix.ElementsEx.Design
                 {
                     if (context.PropertyDescriptor != null)
                     {
-                        // Exact type match, so subclasses of StatusBar open no dialog. No host is
-                        // passed, so added panels are plain instances.
-                        if (context.Instance.GetType() == typeof(StatusBar))
+                        // A StatusBar or a control derived from it. No host is passed, so added
+                        // panels are plain instances.
+                        if (context.Instance is StatusBar)
                         {
                             StatusBar sb = (StatusBar)context.Instance;
                             StatusBarCollectionEditorDialog 
