@@ -25,9 +25,10 @@ namespace BriviNix.ElementsEx
 
 		public void OnIdle(object sender, EventArgs e)
 		{
-			bool cl = ((GetKeyState(VK_CAPITAL) & 0xffff) != 0);
-			bool nl = ((GetKeyState(VK_NUMLOCK) & 0xffff) != 0);
-			bool sl = ((GetKeyState(VK_SCROLL) & 0xffff) != 0);
+			// the low bit is the lock's toggle; the high bit only says the key is held down
+			bool cl = ((GetKeyState(VK_CAPITAL) & 1) != 0);
+			bool nl = ((GetKeyState(VK_NUMLOCK) & 1) != 0);
+			bool sl = ((GetKeyState(VK_SCROLL) & 1) != 0);
 			bool firePanelChanged = false;
 
 			if(sl != ScrollLock)
