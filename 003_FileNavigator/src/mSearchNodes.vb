@@ -150,13 +150,10 @@ Module mSearchNodes
 
                     Case "RENAME_FOLDER"
 
-                        ' Expanding the parent lets the matched child pass the check below.
+                        ' The parent is expanded, so the renamed child shows.
                         tnTreeNode.Expand()
-
-                        If tnTreeNode.IsExpanded = True Then
-                            tnSubNode.Text = stPathToAdd
-                            Return True
-                        End If
+                        tnSubNode.Text = stPathToAdd
+                        Return True
 
                     Case "DELETE_FOLDER"
                         ' Returning right after Remove keeps the loop from going on over the
