@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using System.Windows.Forms;
-using System.Collections.Specialized;
 using System.IO;
 using System.Threading;
 using System.Configuration;
@@ -110,8 +109,6 @@ namespace BP2X.ServerPlugins
             }
             catch (Exception ex)
             {
-                NameValueCollection nvc = new NameValueCollection();
-                nvc.Add("Working Set", Environment.WorkingSet.ToString());
                 _logger.Error(ex.Message, ex);
                 MessageBox.Show(null, ex.Message, "Exception", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 return;
