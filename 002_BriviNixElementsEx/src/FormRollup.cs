@@ -340,15 +340,15 @@ namespace BriviNix.ElementsEx
 				IntPtr mouseMsg = new IntPtr(lParam);
 				// The field order of MouseHookStruct must follow the native layout: point, window
 				// handle, hit-test code, extra info.
-				MouseHookStruct intercept1 = (MouseHookStruct) 
+				MouseHookStruct mouseHook = (MouseHookStruct) 
 					Marshal.PtrToStructure(mouseMsg, typeof (MouseHookStruct));
 				// Only messages aimed at this form's own window are handled.
-				if (_connectedForm.Handle.ToInt32()!=intercept1.Hwnd)		
+				if (_connectedForm.Handle.ToInt32()!=mouseHook.Hwnd)		
 					return CallNextHookEx (mouseHookID, nCode, wParam, lParam);
 				if (wParam == (int) WindowsMessage.WM_NCLBUTTONDBLCLK &&
-					intercept1.HitTestCode == MouseHookStruct.MousePositionCode.HTCAPTION)
+					mouseHook.HitTestCode == MouseHookStruct.MousePositionCode.HTCAPTION)
 				{
-					intercept1.HitTestCode = MouseHookStruct.MousePositionCode.HTNOWHERE;
+					mouseHook.HitTestCode = MouseHookStruct.MousePositionCode.HTNOWHERE;
 					if (RolledUp)
 						RollDown();
 					else

@@ -52,7 +52,7 @@ namespace BriviNix.ElementsEx {
             for (int y = 0; y < height; y++)
             {
                lineAddr  = bd.Stride * y;
-               System.Runtime.InteropServices.Marshal.Copy(new IntPtr(lImgAddr + (int)lineAddr), pixels, 0, width);
+               System.Runtime.InteropServices.Marshal.Copy(new IntPtr(lImgAddr + lineAddr), pixels, 0, width);
 
                for (int x = 0; x < width; x++)
                {

@@ -807,26 +807,26 @@ namespace BriviNix.ElementsEx
 			// Images and settings are copied, but not the control, the regions or the design flag.
 			// The clone is unattached and rebuilds its regions on first use through
 			// GetImageInformation.
-			SkinInfo skinGoods = new SkinInfo();
+			SkinInfo clone = new SkinInfo();
 
-			skinGoods._activeImage = this._activeImage;
-			skinGoods._activeMouseLeaveDrawStyle = this._activeMouseLeaveDrawStyle;
-			skinGoods._activeMouseLeaveImage = this._activeMouseLeaveImage;
-			skinGoods._activeMouseLeaveTransColor = this._activeMouseLeaveTransColor;
-			skinGoods._activeMouseLeaveTransColorSource = this._activeMouseLeaveTransColorSource;
-			skinGoods._activeTransColor = this._activeTransColor;
-			skinGoods._activeTransColorSource = this._activeTransColorSource;
-			skinGoods._enabled = this._enabled;
-			skinGoods._inactiveDrawStyle = this._inactiveDrawStyle;
-			skinGoods._inactiveImage = this._inactiveImage;
-			skinGoods._inactiveMouseOverDrawStyle = this._inactiveMouseOverDrawStyle;
-			skinGoods._inactiveMouseOverImage = this._inactiveMouseOverImage;
-			skinGoods._inactiveMouseOverTransColor = this._inactiveMouseOverTransColor;
-			skinGoods._inactiveMouseOverTransColorSource = this._inactiveMouseOverTransColorSource;
-			skinGoods._inactiveTransColor = this._inactiveTransColor;
-			skinGoods._inactiveTransColorSource = this._inactiveTransColorSource;
+			clone._activeImage = this._activeImage;
+			clone._activeMouseLeaveDrawStyle = this._activeMouseLeaveDrawStyle;
+			clone._activeMouseLeaveImage = this._activeMouseLeaveImage;
+			clone._activeMouseLeaveTransColor = this._activeMouseLeaveTransColor;
+			clone._activeMouseLeaveTransColorSource = this._activeMouseLeaveTransColorSource;
+			clone._activeTransColor = this._activeTransColor;
+			clone._activeTransColorSource = this._activeTransColorSource;
+			clone._enabled = this._enabled;
+			clone._inactiveDrawStyle = this._inactiveDrawStyle;
+			clone._inactiveImage = this._inactiveImage;
+			clone._inactiveMouseOverDrawStyle = this._inactiveMouseOverDrawStyle;
+			clone._inactiveMouseOverImage = this._inactiveMouseOverImage;
+			clone._inactiveMouseOverTransColor = this._inactiveMouseOverTransColor;
+			clone._inactiveMouseOverTransColorSource = this._inactiveMouseOverTransColorSource;
+			clone._inactiveTransColor = this._inactiveTransColor;
+			clone._inactiveTransColorSource = this._inactiveTransColorSource;
 
-			return skinGoods;
+			return clone;
 		}
 		#endregion
 

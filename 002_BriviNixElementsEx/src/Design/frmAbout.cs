@@ -228,7 +228,7 @@ namespace BriviNix.ElementsEx.Design
         }
         private void frmAbout_Load(object sender, System.EventArgs e)
         {
-            labelTitle.Text = System.String.Format("{0} Version {1}", "Elements(Ex)", typeof(frmAbout).Assembly.GetName().Version);
+            labelTitle.Text = System.String.Format("{0} Version {1}", ElementsEx.ProductName, typeof(frmAbout).Assembly.GetName().Version);
             this.Text = "About Elements(Ex)";
         }
         private void lnkFreeUpdate_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
@@ -316,7 +316,7 @@ namespace BriviNix.ElementsEx.Design
                         editorService.ShowDialog(dialog);
                 }
             }
-            return System.String.Format("{0} {1}", "Elements(Ex)", typeof(ExBaseComponent).Assembly.GetName().Version);
+            return System.String.Format("{0} {1}", ElementsEx.ProductName, typeof(ExBaseComponent).Assembly.GetName().Version);
         }
     }
 }
