@@ -223,7 +223,6 @@ Public Class ValidationManager
             s = ""
             a = InvalidMessages
             For Each o In a
-                m = ""
                 m = CStr(o)
                 ' Empty messages are dropped, lines are joined with CR LF, and each line starts
                 ' with " - ". Example: messages "Name required" and "" give " - Name required",
