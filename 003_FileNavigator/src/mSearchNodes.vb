@@ -112,7 +112,7 @@ Module mSearchNodes
         Dim tnNewFolder As TreeNode
 
         With sSelector
-            fFlags = CType(SHGFI.SYSICONINDEX Or SHGFI.TYPENAME, SHGFI)
+            fFlags = SHGFI.SYSICONINDEX Or SHGFI.TYPENAME
         End With
 
         'Add a backslash to end if not already there
