@@ -73,10 +73,10 @@ Partial Public Class NavA
 			lpDrive(intIdx) = SHGetFileInfo("c:\", 0, SFI, Marshal.SizeOf(SFI), SHGFI.SYSICONINDEX Or SHGFI.TYPENAME Or SHGFI.SMALLICON)
 
 			'assign root folder small icon index [intIdx]
-			SendMessage(cNavigator.Handle, 4361, intIdx, lpDrive(intIdx).ToInt32)
+			SendMessage(cNavigator.Handle, TVM_SETIMAGELIST, intIdx, lpDrive(intIdx).ToInt32)
 
 			'assign root folder small icon index [intIdx]
-			SendMessage(cFileList.Handle, 4099, intIdx, lpDrive(intIdx).ToInt32)
+			SendMessage(cFileList.Handle, LVM_SETIMAGELIST, intIdx, lpDrive(intIdx).ToInt32)
 		Next
 
 		'Set properties for cInfo TextBox
@@ -106,11 +106,11 @@ Partial Public Class NavA
 			.HideSelection = False
 
 			lFlags = 3
-			lpFlg = 64
+			lpFlg = Win32API.Shell32.BffStyles.NewDialogStyle
 			strTitle = "Please select a folder below:"
 
 			intLen = lFlags Or lpFlg
-			If (intLen And 64) = 64 Then
+			If (intLen And Win32API.Shell32.BffStyles.NewDialogStyle) = Win32API.Shell32.BffStyles.NewDialogStyle Then
 				Application.OleRequired()
 			End If
 
@@ -125,7 +125,7 @@ Partial Public Class NavA
 
 			Try
 				'create new root folder
-				Win32API.Shell32.SHGetSpecialFolderLocation(lHandle, 0, lpPIDL)
+				Win32API.Shell32.SHGetSpecialFolderLocation(lHandle, FolderID.Desktop, lpPIDL)
 				If (lpPIDL.Equals(IntPtr.Zero)) Then
 					' This Return, and the three below, leave the constructor at once, so the
 					' later tree nodes, the list columns and all four child controls are never
@@ -151,7 +151,7 @@ Partial Public Class NavA
 			Try
 
 				'create local drives root node
-				Win32API.Shell32.SHGetSpecialFolderLocation(lHandle, 17, lpPIDL)
+				Win32API.Shell32.SHGetSpecialFolderLocation(lHandle, FolderID.MyComputer, lpPIDL)
 				If (lpPIDL.Equals(IntPtr.Zero)) Then
 					Return
 				End If
@@ -173,7 +173,7 @@ Partial Public Class NavA
 
 			Try
 				'create my network drives root node
-				Win32API.Shell32.SHGetSpecialFolderLocation(lHandle, 49, lpPIDL)
+				Win32API.Shell32.SHGetSpecialFolderLocation(lHandle, FolderID.NetAndDialUpConnections, lpPIDL)
 				If (lpPIDL.Equals(IntPtr.Zero)) Then
 					Return
 				End If
@@ -200,7 +200,7 @@ Partial Public Class NavA
 				Dim Computers As ArrayList = Picker.GetServerList
 				Dim Computer As String
 
-				Win32API.Shell32.SHGetSpecialFolderLocation(lHandle, 18, lpPIDL)
+				Win32API.Shell32.SHGetSpecialFolderLocation(lHandle, FolderID.NetworkNeighborhood, lpPIDL)
 				If (lpPIDL.Equals(IntPtr.Zero)) Then
 					Return
 				End If
@@ -233,18 +233,18 @@ Partial Public Class NavA
 						'add folders to iNet folder only, if appropriate
 						intIdx = GetDriveType(GetUNCExplorerPath(nodeSubs.FullPath))
 
-						' Type 5 drives are not watched. They go into m_CDROM_STATUS and are
+						' CD-ROM drives are not watched. They go into m_CDROM_STATUS and are
 						' polled by Timer1_Tick instead.
-						If intIdx = 5 Then
+						If intIdx = DRIVE_CDROM Then
 							' Each entry is the drive root followed by the single flag from
 							' IsDriveReady. Timer1_Tick reads the root as the first three
 							' characters and the flag at position 4.
 							ReDim Preserve m_CDROM_STATUS(UBound(m_CDROM_STATUS) + 1)
 							m_CDROM_STATUS(UBound(m_CDROM_STATUS) - 1) = GetUNCExplorerPath(nodeSubs.FullPath) & IsDriveReady(GetUNCExplorerPath(nodeSubs.FullPath))
-						ElseIf (intIdx = 3 Or intIdx = 4 And GetUNCExplorerPath(nodeSubs.FullPath) > "") Then
-							' The first type 3 drive found becomes the starting EXPLORER_PATH;
+						ElseIf (intIdx = DRIVE_FIXED Or intIdx = DRIVE_REMOTE And GetUNCExplorerPath(nodeSubs.FullPath) > "") Then
+							' The first fixed drive found becomes the starting EXPLORER_PATH;
 							' later ones are only watched.
-							If (intIdx = 3 And Not lFoundFlag) Then
+							If (intIdx = DRIVE_FIXED And Not lFoundFlag) Then
 								'required for File System Watcher
 								EXPLORER_PATH = GetUNCExplorerPath(nodeSubs.FullPath)
 								lFoundFlag = True
@@ -623,7 +623,7 @@ Partial Public Class NavA
 			With New System.IO.FileSystemWatcher
 				.Path = stPath
 				.IncludeSubdirectories = True
-				.NotifyFilter = 2
+				.NotifyFilter = System.IO.NotifyFilters.DirectoryName
 				.InternalBufferSize = 12
 				AddHandler .Changed, AddressOf OnDirChanged
 				AddHandler .Created, AddressOf OnDirCreated
@@ -677,7 +677,7 @@ Partial Public Class NavA
 			With New System.IO.FileSystemWatcher
 				.Path = stPath
 				.IncludeSubdirectories = True
-				.NotifyFilter = 1
+				.NotifyFilter = System.IO.NotifyFilters.FileName
 				.InternalBufferSize = 12
 				AddHandler .Changed, AddressOf OnFileChanged
 				AddHandler .Created, AddressOf OnFileCreated
@@ -1024,9 +1024,9 @@ Partial Public Class NavA
 		Get
 			' A result of 0 from the dialog means success; any other result leaves the tree
 			' unchanged.
-			Dim intMaps As Integer = WNetConnectionDialog(hwnd, 1)
+			Dim intMaps As Integer = WNetConnectionDialog(hwnd, RESOURCETYPE_DISK)
 
-			If intMaps = 0 Then
+			If intMaps = NO_ERROR Then
 				Dim lType As Integer
 				Dim udtSFI As New SHFILEINFO
 				Dim lFlags As SHGFI = SHGFI.SYSICONINDEX
@@ -1044,7 +1044,7 @@ Partial Public Class NavA
 							' drive and three give its root. Example: entries start at 1, 4 and 7.
 							For intIdx = 1 To Len(intDrives) - 1
 								lType = GetDriveType(Mid(intDrives, intIdx, 2))
-								If lType = 4 Then
+								If lType = DRIVE_REMOTE Then
 									'determine if disk allready connected and stop if it is because the
 									'user attempted to disconnect before closing the Connection UI.
 									intTemp = InStr(NETWORK_OBJECTS, Mid(intDrives, intIdx, 1))
@@ -1086,13 +1086,13 @@ Partial Public Class NavA
 			Dim lRemainingDrives As String
 			Dim intActiveDrives As String = GetLogicalDrives()
 
-			lReturn = WNetDisconnectDialog(hwnd, 1)
+			lReturn = WNetDisconnectDialog(hwnd, RESOURCETYPE_DISK)
 			lRemainingDrives = GetLogicalDrives()
 			lSavedNetObjects = NETWORK_OBJECTS
 
 			' This acts only when the dialog succeeded and the drive string got shorter, meaning a
 			' drive really went away.
-			If lReturn = 0 And Len(lRemainingDrives) < Len(intActiveDrives) Then
+			If lReturn = NO_ERROR And Len(lRemainingDrives) < Len(intActiveDrives) Then
 				Dim blnFound As Boolean
 				Dim lType As Integer
 				Dim lvlItem As ListViewItem
@@ -1134,7 +1134,7 @@ Partial Public Class NavA
 				For intIdx = 1 To Len(intActiveDrives) - 1
 					lType = GetDriveType(Mid(intActiveDrives, intIdx, 2))
 					' check to see if there was a Disconnect Local Device =? True
-					If lType = 4 Then
+					If lType = DRIVE_REMOTE Then
 
 						' Removing every remote letter still present, ignoring case, from the
 						' saved copy leaves the disconnected one. Example: saved "XYZ" with X and
@@ -1194,7 +1194,7 @@ Partial Public Class NavA
 						lpDrive(intInx) = SHGetFileInfo(vbNullString, 0, SFI, Marshal.SizeOf(SFI), uFlags Or SHGFI.LARGEICON)
 
 						'assign root folder large icon index [intIdx]
-						SendMessage(cFileList.Handle, 4099, intInx, lpDrive(intInx).ToInt32)
+						SendMessage(cFileList.Handle, LVM_SETIMAGELIST, intInx, lpDrive(intInx).ToInt32)
 					Next intInx
 
 				Case "SMALL_ICONS"
@@ -1203,7 +1203,7 @@ Partial Public Class NavA
 						lpDrive(intInx) = SHGetFileInfo(vbNullString, 0, SFI, Marshal.SizeOf(SFI), uFlags Or SHGFI.SMALLICON)
 
 						'assign root folder small icon index [intIdx]
-						SendMessage(cFileList.Handle, 4099, intInx, lpDrive(intInx).ToInt32)
+						SendMessage(cFileList.Handle, LVM_SETIMAGELIST, intInx, lpDrive(intInx).ToInt32)
 					Next intInx
 
 			End Select
@@ -1235,7 +1235,7 @@ Partial Public Class NavA
 						lpDrive(intInx) = SHGetFileInfo(vbNullString, 0, SFI, Marshal.SizeOf(SFI), uFlags Or SHGFI.LARGEICON)
 
 						'assign root folder large icon index [intIdx]
-						SendMessage(cNavigator.Handle, 4361, intInx, lpDrive(intInx).ToInt32)
+						SendMessage(cNavigator.Handle, TVM_SETIMAGELIST, intInx, lpDrive(intInx).ToInt32)
 					Next intInx
 
 				Case "SMALL_ICONS"
@@ -1244,7 +1244,7 @@ Partial Public Class NavA
 						lpDrive(intInx) = SHGetFileInfo(vbNullString, 0, SFI, Marshal.SizeOf(SFI), uFlags Or SHGFI.SMALLICON)
 
 						'assign root folder small icon index [intIdx]
-						SendMessage(cNavigator.Handle, 4361, intInx, lpDrive(intInx).ToInt32)
+						SendMessage(cNavigator.Handle, TVM_SETIMAGELIST, intInx, lpDrive(intInx).ToInt32)
 					Next intInx
 
 			End Select
