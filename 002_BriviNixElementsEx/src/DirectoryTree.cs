@@ -160,13 +160,13 @@ namespace BriviNix.ElementsEx
             set
             {
                 _transparentColor = value;
-                Bitmap bmp1 = (Bitmap)imageList.Images[0];
-                Bitmap bmp2 = (Bitmap)imageList.Images[1];
-                Bitmap bmp3 = (Bitmap)imageList.Images[2];
+                Bitmap driveImage = (Bitmap)imageList.Images[cDriveImageIndex];
+                Bitmap closedImage = (Bitmap)imageList.Images[cClosedImageIndex];
+                Bitmap openImage = (Bitmap)imageList.Images[cOpenImageIndex];
                 imageList.Images.Clear();
-                imageList.Images.Add(bmp1, _transparentColor);
-                imageList.Images.Add(bmp2, _transparentColor);
-                imageList.Images.Add(bmp3, _transparentColor);
+                imageList.Images.Add(driveImage, _transparentColor);
+                imageList.Images.Add(closedImage, _transparentColor);
+                imageList.Images.Add(openImage, _transparentColor);
                 Populate();
             }
         }
@@ -838,13 +838,13 @@ namespace BriviNix.ElementsEx
 
         private void RefreshImages()
         {
-            Bitmap bmp1 = (Bitmap)imageList.Images[0];
-            Bitmap bmp2 = (Bitmap)imageList.Images[1];
-            Bitmap bmp3 = (Bitmap)imageList.Images[2];
+            Bitmap driveImage = (Bitmap)imageList.Images[cDriveImageIndex];
+            Bitmap closedImage = (Bitmap)imageList.Images[cClosedImageIndex];
+            Bitmap openImage = (Bitmap)imageList.Images[cOpenImageIndex];
             imageList.Images.Clear();
-            imageList.Images.Add(bmp1, _transparentColor);
-            imageList.Images.Add(bmp2, _transparentColor);
-            imageList.Images.Add(bmp3, _transparentColor);
+            imageList.Images.Add(driveImage, _transparentColor);
+            imageList.Images.Add(closedImage, _transparentColor);
+            imageList.Images.Add(openImage, _transparentColor);
         }       
 
         /// <summary>

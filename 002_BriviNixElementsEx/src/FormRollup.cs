@@ -140,7 +140,7 @@ namespace BriviNix.ElementsEx
 
 			protected const int MF_BYCOMMAND = 0x00000000;
 
-			protected const int MF_enabled = 0x00000000;
+			protected const int MF_ENABLED = 0x00000000;
 			protected const int MF_GRAYED = 0x00000001;
 
 			protected const int IDM_ROLLUP = 0x00001000; 
@@ -369,7 +369,7 @@ namespace BriviNix.ElementsEx
 				int hMenu = GetSystemMenu(ConnectedForm.Handle.ToInt32(),false);
 				AppendMenu(hMenu,MF_SEPARATOR,IDM_ROLLUPSEP,String.Empty);
 						
-				AppendMenu(hMenu,Enabled?MF_enabled:MF_GRAYED,IDM_ROLLUP,RolledUp?"Roll Down":"Roll Up");
+				AppendMenu(hMenu,Enabled?MF_ENABLED:MF_GRAYED,IDM_ROLLUP,RolledUp?"Roll Down":"Roll Up");
 				// The menu command arrives through the thread's message loop, where this filter
 				// picks it up.
 				Application.AddMessageFilter(this);
@@ -379,17 +379,15 @@ namespace BriviNix.ElementsEx
 				if (ConnectedForm==null) return;
 				Application.RemoveMessageFilter(this);
 				int hMenu = GetSystemMenu(ConnectedForm.Handle.ToInt32(),false);
-				// MF_enabled is 0, the same value as MF_BYCOMMAND, so items are found by command
-				// id, not by position.
-				DeleteMenu(hMenu,IDM_ROLLUP,MF_enabled);
-				DeleteMenu(hMenu,IDM_ROLLUPSEP,MF_enabled);
+				DeleteMenu(hMenu,IDM_ROLLUP,MF_BYCOMMAND);
+				DeleteMenu(hMenu,IDM_ROLLUPSEP,MF_BYCOMMAND);
 			}
 			protected void ChangeSystemMenuItemText(string newText)
 			{
 				if (ConnectedForm==null) return;
 				int hMenu = GetSystemMenu(ConnectedForm.Handle.ToInt32(),false);
 				// Flags are by-command (0) plus either enabled (0) or grayed (1).
-				ModifyMenu(hMenu,IDM_ROLLUP,Enabled?MF_enabled:MF_GRAYED,IDM_ROLLUP,newText);
+				ModifyMenu(hMenu,IDM_ROLLUP,Enabled?MF_ENABLED:MF_GRAYED,IDM_ROLLUP,newText);
 			}
 			public void Register()
 			{
