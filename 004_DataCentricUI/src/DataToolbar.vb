@@ -206,8 +206,7 @@ Public Class DataToolbar
         rReturnCode = MsgBox(strPrompt, MsgBoxStyle.OkCancel)
 
         Select Case rReturnCode
-            ' MsgBoxResult.Cancel has the value 2.
-            Case 2  '2 = CANCEL
+            Case MsgBoxResult.Cancel
                 Return True  'Does not move to the new record
             Case Else
                 Return False

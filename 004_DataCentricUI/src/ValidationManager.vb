@@ -229,7 +229,7 @@ Public Class ValidationManager
                 ' and no messages give "".
                 If Len(m) > 0 Then
                     If Len(s) > 0 Then
-                        s = s & Chr(13) & Chr(10)
+                        s = s & vbCrLf
                     End If
                     s = s & " - " & m
                 End If

@@ -291,7 +291,7 @@ Public MustInherit Class ValidatorBase
                 sMessage = GetErrorMessage(objCtrl)
                 If Len(sMessage) > 0 Then
                     If Len(sSummary) > 0 Then
-                        sSummary = sSummary & Chr(13) & Chr(10)
+                        sSummary = sSummary & vbCrLf
                     End If
                     sSummary = sSummary & sMessage
                 End If
