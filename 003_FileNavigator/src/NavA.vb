@@ -827,8 +827,8 @@ Partial Public Class NavA
 										nodeSubs.Nodes.Add(CDInserted(shItems(shCounter)))
 
 										'mark offline attribute nodes by changing ForeColor property
-										If lAttributes <> 16 Then
-											' Any attribute value other than exactly 16 gets the
+										If lAttributes <> FILE_ATTRIBUTE_DIRECTORY Then
+											' Any attribute value other than FILE_ATTRIBUTE_DIRECTORY gets the
 											' pale colour, so a folder with any further attribute
 											' bit is marked too. The child index equals shCounter
 											' only because the "N" branch stripped every child of

@@ -47,7 +47,7 @@ Public Class cNavigator
 			nodeFolder = node.Nodes.Add(System.IO.Path.GetFileName(stFolder))
 			nodeFolder.ImageIndex = SFI.iIcon
 			nodeFolder.SelectedImageIndex = SFI.iIcon
-			If GetFileAttributes(stFolder) <> 16 Then
+			If GetFileAttributes(stFolder) <> FILE_ATTRIBUTE_DIRECTORY Then
 				nodeFolder.ForeColor = Color.LightSteelBlue
 			End If
 		Next stFolder
