@@ -1107,8 +1107,8 @@ namespace BriviNix.ElementsEx
 						itemArea.Y = _ItemArea.Y + ((i + 1) * 3) + (i * itemHeight);
 					else
 					{
-						int _i = i - _StartingItemIndex;
-						itemArea.Y = _ItemArea.Y + ((_i + 1) * 3) + (_i * itemHeight);
+						int shownIndex = i - _StartingItemIndex;
+						itemArea.Y = _ItemArea.Y + ((shownIndex + 1) * 3) + (shownIndex * itemHeight);
 					}
 
 					if (itemArea.Y >= yClipMax)
