@@ -313,7 +313,7 @@ namespace BriviNix.ElementsEx
 				// This is a thread-local hook on the UI thread, so no module handle is passed. It
 				// sees mouse messages for every window of the thread.
 				mouseHookID = SetWindowsHookEx( 7/*WH_MOUSE*/, 
-					hookMouseProcHandler, 0, (int) GetCurrentThreadId());
+					hookMouseProcHandler, 0, GetCurrentThreadId());
 				hooked = true;
 			}
 			protected void DeregisterHook()
