@@ -160,13 +160,7 @@ namespace BriviNix.ElementsEx
             set
             {
                 _transparentColor = value;
-                Bitmap driveImage = (Bitmap)imageList.Images[cDriveImageIndex];
-                Bitmap closedImage = (Bitmap)imageList.Images[cClosedImageIndex];
-                Bitmap openImage = (Bitmap)imageList.Images[cOpenImageIndex];
-                imageList.Images.Clear();
-                imageList.Images.Add(driveImage, _transparentColor);
-                imageList.Images.Add(closedImage, _transparentColor);
-                imageList.Images.Add(openImage, _transparentColor);
+                RefreshImages();
                 Populate();
             }
         }

@@ -229,7 +229,7 @@ namespace BriviNix.ElementsEx.Design
         private void frmAbout_Load(object sender, System.EventArgs e)
         {
             labelTitle.Text = System.String.Format("{0} Version {1}", ElementsEx.ProductName, typeof(frmAbout).Assembly.GetName().Version);
-            this.Text = "About Elements(Ex)";
+            this.Text = "About " + ElementsEx.ProductName;
         }
         private void lnkFreeUpdate_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
@@ -316,7 +316,7 @@ namespace BriviNix.ElementsEx.Design
                         editorService.ShowDialog(dialog);
                 }
             }
-            return System.String.Format("{0} {1}", ElementsEx.ProductName, typeof(ExBaseComponent).Assembly.GetName().Version);
+            return ElementsEx.VersionText;
         }
     }
 }
